@@ -197,6 +197,8 @@ Public Class Enums
         Registered = 0
         Unregistered = 1
         Banned = 2
+        test_waitingActivation = 3
+        pending_deactivation = 4
     End Enum
 
 #End Region

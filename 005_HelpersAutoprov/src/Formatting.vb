@@ -6,4 +6,25 @@ Public Class Formatting
         Return Format(inDate, "yyyy-MM-ddTHH-mm-ss")
     End Function
 
+    ''' <summary>
+    ''' Display form of a licence key: blocks of four characters joined by "-", so a 20-character
+    ''' key fills the 24 characters of the licence page's key box. JugglerLicenser.GetClearCode
+    ''' removes the dashes again.
+    ''' </summary>
+    Public Shared Function FormatCode(licenseKey As String) As String
+        Dim blocks As New List(Of String)
+        For i As Integer = 1 To Len(licenseKey) Step 4
+            blocks.Add(Mid(licenseKey, i, 4))
+        Next
+        Return String.Join("-", blocks)
+    End Function
+
+    ''' <summary>
+    ''' The display form of FormatCode with every character but the last four shown as "*".
+    ''' </summary>
+    Public Shared Function FormatCodeHidden(licenseKey As String) As String
+        Dim shown As Integer = Math.Min(4, Len(licenseKey))
+        Return FormatCode(New String("*"c, Len(licenseKey) - shown) & Right(licenseKey, shown))
+    End Function
+
 End Class

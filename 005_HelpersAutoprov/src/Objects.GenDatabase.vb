@@ -25,7 +25,7 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("AccountGUID", FieldType.Integer, "", False))
                     ' This default is whatever Common.OleDbDate returns when this list is built,
                     ' not a value written into the source.
-                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("PollDateLimit", FieldType.Date, Common.OleDbDate(, True), False))
+                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("PollDateLimit", FieldType.Date, HelpersObnorelPublic.Common.OleDbDate(, True), False))
                 End With
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_reload), FieldsDeclaration)
             End Sub
@@ -40,8 +40,8 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("AccountGUID", FieldType.Integer, "", False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("PollMessageID", FieldType.Integer, "", False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("MessageLevel", FieldType.SmallInt, "0", False))
-                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("MessageDateLimit", FieldType.Date, Common.OleDbDate(, True), False))
-                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("CreatedDate", FieldType.Date, Common.OleDbDate(, True), False))
+                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("MessageDateLimit", FieldType.Date, HelpersObnorelPublic.Common.OleDbDate(, True), False))
+                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("CreatedDate", FieldType.Date, HelpersObnorelPublic.Common.OleDbDate(, True), False))
                 End With
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_messages), FieldsDeclaration)
             End Sub
@@ -56,7 +56,7 @@ Partial Public Class Queries
                     ' SmallInt is 16-bit, so PollCount cannot exceed 32767. It has no default,
                     ' unlike the SmallInt columns in schemes.
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("PollCount", FieldType.SmallInt, "", False))
-                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("CreatedDate", FieldType.Date, Common.OleDbDate(, True), False))
+                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("CreatedDate", FieldType.Date, HelpersObnorelPublic.Common.OleDbDate(, True), False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("RoboTimeStamp", FieldType.Date, "", False))
                 End With
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_counter), FieldsDeclaration)
@@ -88,7 +88,7 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("ACSServer", FieldType.LongVarWChar, "", False))
                     ' As a SmallInt, maxLicences cannot go above 32767.
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("maxLicences", FieldType.SmallInt, "0", False))
-                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("validUntil", FieldType.Date, Common.OleDbDate(, True), False))
+                    .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("validUntil", FieldType.Date, HelpersObnorelPublic.Common.OleDbDate(, True), False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("forceDisplayName", FieldType.Boolean, "0", False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("forceUsername", FieldType.Boolean, "0", False))
                     .Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("forceAuthUsername", FieldType.Boolean, "0", False))
@@ -211,7 +211,7 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Email", FieldType.Text, "", False, False))
                     ' The SQLite DateTime default comes from the same Common.OleDbDate helper the
                     ' OleDB tables use, evaluated when this list is built.
-                    .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", FieldType.DateTime, Common.OleDbDate(, True), False, False))
+                    .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", FieldType.DateTime, HelpersObnorelPublic.Common.OleDbDate(, True), False, False))
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Deleted", FieldType.Integer, "0", False, False))
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("RoboTimeStamp", FieldType.DateTime, "", False, False))
                 End With
@@ -266,7 +266,7 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CntErrors", FieldType.Integer, "", False, False))
                     ' This table has no RoboTimeStamp column, unlike the other tables in this
                     ' file; CreatedDate is its only date.
-                    .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", FieldType.DateTime, Common.OleDbDate(, True), False, False))
+                    .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", FieldType.DateTime, HelpersObnorelPublic.Common.OleDbDate(, True), False, False))
                 End With
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_autobackup), FieldsDeclaration)
             End Sub

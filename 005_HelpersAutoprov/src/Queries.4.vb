@@ -242,6 +242,8 @@ Partial Public Class Queries
     End Class
 
     Public Class DB
+        ' Gives the Queries code, where DB names this class, HelpersAutoprov.DB.GetTableName.
+        Inherits HelpersAutoprov.DB
         Public Class Files
             ''' <summary>
             ''' Returns the files of one scheme; the byte column is loaded only when asked for.

@@ -87,7 +87,7 @@ Public Class Config
         With _syncTypes
             .Add(New Structures.Config.ServerSync With {
                  .Enabled = False,
-                 .Type = Enums.Sync.PhoneLicenses,
+                 .Type = Enums.Sync.SyncType.PhoneLicenses,
                  .TimeStamp = Consts.Config.Sync.PhoneLicenses.TimeStamp,
                  .Description = Consts.Config.Sync.PhoneLicenses.Description,
                  .IsBgTask = False,

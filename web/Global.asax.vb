@@ -1,0 +1,20 @@
+''' <summary>
+''' The application class of Global.asax: Application_Start sets the library going.
+''' </summary>
+Public Class Global_asax
+    Inherits System.Web.HttpApplication
+
+    Sub Application_Start(sender As Object, e As EventArgs)
+        HelpersAutoprov.Application.SetDbConnectionsII(False)
+        HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_NinjaToolsHelper", False)
+        HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_License", False)
+    End Sub
+
+End Class
+
+Namespace ASP
+    ''' <summary>The type name that a web-site build gives Global.asax; pages name it.</summary>
+    Public Class global_asax
+        Inherits Global.Global_asax
+    End Class
+End Namespace
