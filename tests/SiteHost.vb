@@ -108,15 +108,33 @@ Public Class SiteHost
         Public ReadOnly Output As New MemoryStream
         Public ReadOnly Headers As New Text.StringBuilder
         Public Status As Integer = 200
-        Private ReadOnly _body As Byte(), _contentType As String, _remoteAddress As String
+        Private ReadOnly _body As Byte(), _contentType As String, _remoteAddress As String, _page As String, _query As String
 
         Public Sub New(page As String, query As String, body As Byte(), contentType As String, remoteAddress As String)
             MyBase.New(page, query, New StringWriter)
+            _page = "/" & page
+            _query = query
             _body = body
             _contentType = contentType
             _remoteAddress = remoteAddress
         End Sub
 
+        ' Pages in subfolders: the whole page is the path (no PathInfo).
+        Public Overrides Function GetUriPath() As String
+            Return _page
+        End Function
+        Public Overrides Function GetFilePath() As String
+            Return _page
+        End Function
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+        Public Overrides Function GetFilePathTranslated() As String
+            Return Path.Combine(System.Web.HttpRuntime.AppDomainAppPath, _page.Substring(1))
+        End Function
+        Public Overrides Function GetRawUrl() As String
+            Return _page & If(_query = "", "", "?" & _query)
+        End Function
         Public Overrides Function GetHttpVerbName() As String
             Return If(_body Is Nothing, "GET", "POST")
         End Function

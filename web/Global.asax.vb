@@ -8,6 +8,13 @@ Public Class Global_asax
         HelpersAutoprov.Application.SetDbConnectionsII(False)
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_NinjaToolsHelper", False)
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_License", False)
+        Dim lic As HelpersAutoprov.XLicense.Lic = Application("Application_License")
+        HelpersAutoprov.Queries.CheckDB.CheckDbTables(lic.serverType, lic.Licensing.Enabled, lic.Licensing.UseInternRequest)
+        HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()
+        HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()
+        HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_Profiles", False)
+        HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_BrandParamSalts", False)
+        HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_PollData", False)
     End Sub
 
 End Class

@@ -5,6 +5,8 @@ Imports HelpersObnorelPublic
 Imports AutoprovLibs.v1
 Imports SharedLibraries
 Imports HelpersAutoprov
+Imports Enums = HelpersAutoprov.Enums
+Imports Common = HelpersObnorelPublic.Common
 
 Partial Class licenseRequest
     Inherits System.Web.UI.Page
@@ -61,7 +63,7 @@ Partial Class licenseRequest
         Public QueryStringError As [Error] = [Error].NotSet
         Public QueryStringErrorString As String = ""
 
-        Public RequestType As Enums.ServiceRequestType = Enums.ServiceRequestType.None
+        Public RequestType As Enums.ServiceRequestType = Enums.ServiceRequestType.NotSet
 
 
         Public JugglerKey As New KeysLicense.Autoprovisioning.JugglerKey
@@ -104,7 +106,7 @@ Partial Class licenseRequest
                     ' Get the request type
                     Try
                         Me.RequestType = Me.GetRequestType(.Item("type"))
-                        If Me.RequestType = Enums.ServiceRequestType.None Then
+                        If Me.RequestType = Enums.ServiceRequestType.NotSet Then
                             Me.QueryStringError = [Error].No_request_type_defined
                             Exit Sub
                         End If
@@ -114,8 +116,8 @@ Partial Class licenseRequest
                     End Try
 
                     ' Get number of licenses
-                    If (Me.RequestType = Enums.ServiceRequestType.Request Or
-                        Me.RequestType = Enums.ServiceRequestType.Update) Then
+                    If (Me.RequestType = Enums.ServiceRequestType.request_license Or
+                        Me.RequestType = Enums.ServiceRequestType.update_license) Then
                         If (.Item("qty") = "" OrElse
                             Not IsNumeric(.Item("qty")) OrElse
                             .Item("qty") < 1) Then
@@ -127,8 +129,8 @@ Partial Class licenseRequest
                     End If
 
 
-                    If (Me.RequestType = Enums.ServiceRequestType.Update Or
-                        Me.RequestType = Enums.ServiceRequestType.Remove) Then
+                    If (Me.RequestType = Enums.ServiceRequestType.update_license Or
+                        Me.RequestType = Enums.ServiceRequestType.remove_license) Then
 
                         Dim AID As String = .Item("aid")
                         ' Resolve possible masks in AID
@@ -140,9 +142,9 @@ Partial Class licenseRequest
 
                         Else
                             ' Try to find this license in the db
-                            Dim dbLicensingTable As String = DB.GetTableName(AutoprovConsts.dbTables.Licensing)
-                            Dim dbProductList As String = DB.GetTableName(AutoprovConsts.dbTables.Shop2Productlist)
-                            Dim dbProfiles As String = DB.GetTableName(AutoprovConsts.dbTables.XWCG_Profiles)
+                            Dim dbLicensingTable As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
+                            Dim dbProductList As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
+                            Dim dbProfiles As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
 
                             Dim licensing As New KeysLicense(7, saltKey, dbLicensingTable, dbProductList, dbProfiles)
                             Dim intern As New KeysLicense.Autoprovisioning
@@ -264,15 +266,15 @@ Partial Class licenseRequest
 
 
         Private Function GetRequestType(ByVal strRequestType As String) As Enums.ServiceRequestType
-            RequestType = Enums.ServiceRequestType.None
+            RequestType = Enums.ServiceRequestType.NotSet
             If strRequestType > "" Then
                 strRequestType = strRequestType.ToLower
-                If strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.Request) Then
-                    RequestType = Enums.ServiceRequestType.Request
-                ElseIf strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.Update) Then
-                    RequestType = Enums.ServiceRequestType.Update
-                ElseIf strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.Remove) Then
-                    RequestType = Enums.ServiceRequestType.Remove
+                If strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.request_license) Then
+                    RequestType = Enums.ServiceRequestType.request_license
+                ElseIf strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.update_license) Then
+                    RequestType = Enums.ServiceRequestType.update_license
+                ElseIf strRequestType = [Enum].GetName(GetType(Enums.ServiceRequestType), Enums.ServiceRequestType.remove_license) Then
+                    RequestType = Enums.ServiceRequestType.remove_license
                 End If
             End If
 
@@ -357,7 +359,7 @@ Partial Class licenseRequest
                 _QS.QueryStringErrorString = responseString
                 ResponseXML(_QS)
 
-            ElseIf QS.RequestType = Enums.ServiceRequestType.Request Then
+            ElseIf QS.RequestType = Enums.ServiceRequestType.request_license Then
                 responseString = JugglerLicenser.GetClearCode(responseString)
                 If responseString = "" OrElse
                    (responseString.Length >= 16 AndAlso responseString.Length <= 32) Then
@@ -381,8 +383,8 @@ Partial Class licenseRequest
                         "",
                         "",
                         "",
-                        QS.InvoiceNumber,
                         QS.CustomerNumber,
+                        QS.InvoiceNumber,
                         QS.SchemeGUID,
                         QS.BrandID,
                         Now,
@@ -399,11 +401,11 @@ Partial Class licenseRequest
 
                 ResponseXML(QS, responseString)
 
-            ElseIf QS.RequestType = Enums.ServiceRequestType.Update Then
+            ElseIf QS.RequestType = Enums.ServiceRequestType.update_license Then
                 Queries2.NinjaLicensing.UpdateLicense(QS.JugglerKey.LicenseKey, QS.Quantity)
                 ResponseXML(QS, QS.JugglerKey.LicenseKey)
 
-            ElseIf QS.RequestType = Enums.ServiceRequestType.Remove Then
+            ElseIf QS.RequestType = Enums.ServiceRequestType.remove_license Then
                 Queries2.NinjaLicensing.RemoveLicense(QS.JugglerKey.LicenseKey)
                 ResponseXML(QS, QS.JugglerKey.LicenseKey)
 
@@ -416,7 +418,7 @@ Partial Class licenseRequest
 
         ' AID will only be submitted in the update and remove requests.
         Select Case QS.RequestType
-            Case Enums.ServiceRequestType.Request
+            Case Enums.ServiceRequestType.request_license
                 responseString = Queries2.ShopLicenses.RequestLicense(
                     Me._lic.Licensing.UseInternRequest,
                     QS.CustomerGUID,
@@ -434,7 +436,7 @@ Partial Class licenseRequest
                     False,
                     QS.IsTestRequest)
 
-            Case Enums.ServiceRequestType.Update
+            Case Enums.ServiceRequestType.update_license
                 Queries2.ShopLicenses.UpdateLicense(
                     Me._lic.Licensing.UseInternRequest,
                     QS.CustomerGUID,
@@ -444,7 +446,7 @@ Partial Class licenseRequest
                     QS.JugglerKey.LicenseKey,
                     QS.Quantity)
 
-            Case Enums.ServiceRequestType.Remove
+            Case Enums.ServiceRequestType.remove_license
                 Queries2.ShopLicenses.RemoveLicense(
                     Me._lic.Licensing.UseInternRequest,
                     QS.CustomerGUID,

@@ -1,8 +1,5 @@
 Imports AutoprovConsts
-Imports AutoprovConsts.dbTables
 Imports AutoprovConsts.ActivatorsSpecialFields
-Imports AutoprovConsts.ParamsTypes
-Imports AutoprovConsts.MessageTypes
 
 Imports AutoprovLibs
 Imports AutoprovLibs.v1.Rules
@@ -38,31 +35,31 @@ Partial Class services
 
             Select Case Service.GetServiceType()
                 Case HelpersAutoprov.Services.Service.TIMESTAMP : ResponseTimestamp()
-                Case HelpersAutoprov.Services.Service.VERSION : ResponseAppVersion()
-                Case HelpersAutoprov.Services.Service.CHECKMASTERLICENSE : ResponseCheckMasterLicense()
-                Case HelpersAutoprov.Services.Service.SERVERVARIABLES : ResponseServerVariables()
-                Case HelpersAutoprov.Services.Service.DOWNLOADSOFTWARE : DownloadSoftwarePack()
-                Case HelpersAutoprov.Services.Service.RELOADLICENSE : ReloadLicense()
-                Case HelpersAutoprov.Services.Service.DBDUMP : ResponseDbDump()
-                Case HelpersAutoprov.Services.Service.SETAPPCONFIGURATION : HelpersObnorelPublic.HTTP.ResponseString(CStr(1))
-                Case HelpersAutoprov.Services.Service.IMPORTDATA_CONTENTTYPE : ReceiveData()
-                Case HelpersAutoprov.Services.Service.CHECKSYNC : Sync.ManageSync(Request.InputStream, Request.ContentLength) : Exit Sub
+                Case HelpersAutoprov.Services.Service.get_app_version : ResponseAppVersion()
+                Case HelpersAutoprov.Services.Service.check_master_license : ResponseCheckMasterLicense()
+                Case HelpersAutoprov.Services.Service.server_vars : ResponseServerVariables()
+                Case HelpersAutoprov.Services.Service.download_software_pack : DownloadSoftwarePack()
+                Case HelpersAutoprov.Services.Service.reload_license : ReloadLicense()
+                Case HelpersAutoprov.Services.Service.get_dump : ResponseDbDump()
+                Case HelpersAutoprov.Services.Service.set_app_configuration : HelpersObnorelPublic.HTTP.ResponseString(CStr(1))
+                Case HelpersAutoprov.Services.Service.import_data : ReceiveData()
+                Case HelpersAutoprov.Services.Service.sync_lic : Sync.ManageSync(Request.InputStream, Request.ContentLength) : Exit Sub
                 Case HelpersAutoprov.Services.Service.DOWNLOAD_FILE : DownloadFile()
-                Case HelpersAutoprov.Services.Service.VALIDATE_ACS
-                Case HelpersAutoprov.Services.Service.RELOADBRANDPARAMSALTS : ReloadBrandParamSalts()
-                Case HelpersAutoprov.Services.Service.RELOADPROFILES : ReloadProfiles()
+                Case HelpersAutoprov.Services.Service.validate_acs
+                Case HelpersAutoprov.Services.Service.reload_brand_param_salts : ReloadBrandParamSalts()
+                Case HelpersAutoprov.Services.Service.reload_profiles : ReloadProfiles()
                 Case HelpersAutoprov.Services.Service.IMPORT_ACCOUNTS : ImportAccounts()
-                Case HelpersAutoprov.Services.Service.REQUESTLICENSE : PhoneLicensing.ResponseRequestLicense(_license.Licensing.UseInternRequest, _license.Licensing.TrialDays) : Exit Sub
-                Case HelpersAutoprov.Services.Service.CUSTOMERLICENSEKEY : PhoneLicensingX.ResponseCustomerLicenseKeys() : Exit Sub
-                Case HelpersAutoprov.Services.Service.ACTIVATELICENSE : ResponseActivateLicense()
-                Case HelpersAutoprov.Services.Service.DESACTIVATELICENSE : ResponseDeactivateLicense()
-                Case HelpersAutoprov.Services.Service.UNREGISTERLICENSE : ResponseUnregisterLicense()
-                Case HelpersAutoprov.Services.Service.UNREGISTERPHONEID : ResponseUnregisterPhoneID()
-                Case HelpersAutoprov.Services.Service.LICENSEPHONEIDLIST : ResponseLicensePhoneIdList()
-                Case HelpersAutoprov.Services.Service.UPDATE_PHONEIDMD5 : TempTasks.UpdatePhoneIdsMd5()
-                Case HelpersAutoprov.Services.Service.RESPONSE_PROFILES : ResponseProfiles()
-                Case HelpersAutoprov.Services.Service.RESPONSE_BRANDPARAMSALTS : ResponseBrandParamSalts()
-                Case HelpersAutoprov.Services.Service.RESPONSE_DBANYTHING : ResponseDbAnything()
+                Case HelpersAutoprov.Services.Service.phone_licensing : PhoneLicensing.ResponseRequestLicense(_license.Licensing.UseInternRequest, _license.Licensing.TrialDays) : Exit Sub
+                Case HelpersAutoprov.Services.Service.phone_licensing_x : PhoneLicensingX.ResponseCustomerLicenseKeys() : Exit Sub
+                Case HelpersAutoprov.Services.Service.activate_license : ResponseActivateLicense()
+                Case HelpersAutoprov.Services.Service.deactivate_license : ResponseDeactivateLicense()
+                Case HelpersAutoprov.Services.Service.unregister_license : ResponseUnregisterLicense()
+                Case HelpersAutoprov.Services.Service.unregister_phoneid : ResponseUnregisterPhoneID()
+                Case HelpersAutoprov.Services.Service.license_phoneid_list : ResponseLicensePhoneIdList()
+                Case HelpersAutoprov.Services.Service.tmp_update_phoneids_md5 : TempTasks.UpdatePhoneIdsMd5()
+                Case HelpersAutoprov.Services.Service.tmp_show_profiles : ResponseProfiles()
+                Case HelpersAutoprov.Services.Service.tmp_show_bps : ResponseBrandParamSalts()
+                Case HelpersAutoprov.Services.Service.tmp_get_anything : ResponseDbAnything()
             End Select
 
             If Request.InputStream.Length > 0 Then ManageRequestInputStream()
@@ -153,7 +150,7 @@ Partial Class services
         Dim ds As New DataSet
 
         Try
-            ds.ReadXml(xmlF)
+            ds.ReadXml(New StringReader(File.ReadAllText(xmlF)))
         Catch ex As Exception
             HelpersAutoprov.Log.WriteLog("ResponseCheckMasterLicense", "cannot read xml from " & xmlF)
         End Try
@@ -183,7 +180,7 @@ Partial Class services
 
         If SchemeGUID > "" And lic.Brands(0).BrandName > "" Then
             'get the software master file
-            Dim drProf As DataRow = Queries2.Common.GetDataRow(dbTables.tblProfiles, SchemeGUID)
+            Dim drProf As DataRow = Queries2.Common.GetDataRow(dbTables.ninja_schemes, SchemeGUID)
             If drProf IsNot Nothing Then
 
                 'get the archive name
@@ -191,7 +188,7 @@ Partial Class services
                 Dim drArchiveName As DataRow = Queries2.XWCG.getParams(SchemeGUID, "", paramsTypes.NinjaWizard_GUI, MessageTypes.Standard)
                 If drArchiveName IsNot Nothing Then
                     Dim ParamsString As String = drArchiveName.Item("params")
-                    If ParamsString > "" Then archiveName = Params.GetParamValue(ParamsString, "\CompilerValue\ArchiveName", Params.paramsListDelimiter.NewLine)
+                    If ParamsString > "" Then archiveName = Params.GetParamValue(ParamsString, "\CompilerValue\ArchiveName", Params.paramsListDelimiter.LineBreak)
                 End If
 
                 'get the brand name
@@ -235,18 +232,10 @@ Partial Class services
     End Sub
 
     Private Sub ResponseDbDump()
-        Dim dbt() As AutoprovConsts.dbTables = {dbTables.tblAccounts, _
-                                                     dbTables.tblBrandsEnabled, _
-                                                     dbTables.tblAccountGroups, _
-                                                     dbTables.tblParams, _
-                                                     dbTables.tblParamsMasters, _
-                                                     dbTables.tblReplaces, _
-                                                     dbTables.tblReplacesGroups, _
-                                                     dbTables.tblReplacesMasters, _
-                                                     dbTables.tblReplacesRequests, _
-                                                     dbTables.tblScheduledTasks, _
-                                                     dbTables.tblSyncDbs, _
-                                                     dbTables.tblProfiles _
+        Dim dbt() As AutoprovConsts.dbTables = {dbTables.ninja_accounts, _
+                                                     dbTables.ninja_groups, _
+                                                     dbTables.ninja_params, _
+                                                     dbTables.ninja_schemes _
                                                     }
         Dim dataExp() As Byte = Queries2.ImportExport.ExportDatabase(dbt, Nothing)
         Dim dsLen As Integer = IIf(dataExp IsNot Nothing, dataExp.Length, "NULL")
@@ -591,7 +580,7 @@ Partial Class services
         For Each itm As String In strParams
             If itm > "" AndAlso itm.IndexOf("=") > -1 Then
                 Dim v() As String = Split(itm, "=")
-                If v.Length > 1 AndAlso v.Item(0).ToLower = [Enum].GetName(GetType(qsParamName), qsParam) Then retvalue = v.Item(1)
+                If v.Length > 1 AndAlso v(0).ToLower = [Enum].GetName(GetType(qsParamName), qsParam) Then retvalue = v(1)
             End If
         Next
         Return retvalue
@@ -662,7 +651,7 @@ Partial Class services
 
         If unregistered Then
             'add to the log table
-            Queries2.NinjaLicensing.AddLicenseLog(autoprovLicenseKey, phoneid, "", HelpersAutoprov.Enums.PhoneStatus.Unregistered, HelpersAutoprov.Enums.RegUnregReason.UnregisterPhoneIdService)
+            Queries2.NinjaLicensing.AddLicenseLog(autoprovLicenseKey, phoneid, "", HelpersAutoprov.Enums.PhoneStatus.Unregistered, HelpersAutoprov.Enums.RegUnregReason.Unregister_Manual)
         End If
 
         Dim xDoc As XmlDocument = HelpersObnorelPublic.XML.XmlBuilder.XmlInitXmlDoc("NinjaAutoprov")

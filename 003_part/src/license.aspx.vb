@@ -9,6 +9,7 @@ Imports HelpersLicense
 Imports HelpersLicenseForm
 Imports AutoprovLibs.v1
 Imports HelpersObnorelPublic
+Imports Enums = HelpersAutoprov.Enums
 
 ''' <summary>
 ''' Licensing page for the softphone and its settings editor. Init reads the application license,
@@ -174,9 +175,9 @@ Public Class licensing_default_license
             Next
         End If
 
-        conStr = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.autoprov_licenses_keys)
-        table_KeysLicenseAPB = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.autoprov_licenses_phones)
-        table_KeysLicenseAPV = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.autoprov_vendors)
+        conStr = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
+        table_KeysLicenseAPB = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
+        table_KeysLicenseAPV = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
         pHelpersKeysLicense = New KeysLicense(pXLicense.Licensing.TrialDays, _
             "YOUR_LICENSE_SECRET", _
             conStr, _
@@ -212,16 +213,16 @@ Public Class licensing_default_license
         ' The checks run in this order, and only the first missing value is reported.
         If pRequest.SessionID = "" Then
             result = False
-            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.SoftphoneSession_Invalid)
+            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.Empty_session_id)
         ElseIf pRequest.LicID = "" Then
             result = False
-            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.LIC_NotFound)
+            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.Empty_LICID)
         ElseIf pRequest.scheme.GUID = "" Then
             result = False
-            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.SCHEME_Invalid)
+            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.Profile_not_found)
         ElseIf pRequest.BrandID = 0 Then
             result = False
-            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.BRAND_GUID_NotRecognized)
+            errMsg = HelpersLicensing_2015.PageTools.GetEnumDescription(pRM, Enums.ResponseStatus.Empty_brand_id)
         End If
 
         If result = False Then
@@ -600,7 +601,7 @@ Public Class licensing_default_license
             Dim phId As Enums.PhoneStatus = HelpersAutoprov.LICID.GetPhoneStatus(jugg, pRequest.LicID, pRequest.LicID_Left)
             Dim regPhonesCount, waitingActivationCount, pendingDeactivationCount As Integer
 
-            regPhonesCount = jugg.PhoneIDs.FindAll(Function(x) x.PhoneStatus = Enums.PhoneStatus.OK).Count
+            regPhonesCount = jugg.PhoneIDs.FindAll(Function(x) x.PhoneStatus = Enums.PhoneStatus.Registered).Count
             waitingActivationCount = jugg.PhoneIDs.FindAll(Function(x) x.PhoneStatus = Enums.PhoneStatus.test_waitingActivation).Count
             pendingDeactivationCount = jugg.PhoneIDs.FindAll(Function(x) x.PhoneStatus = Enums.PhoneStatus.pending_deactivation).Count
 
@@ -611,7 +612,7 @@ Public Class licensing_default_license
             val_summary_cnt_available.Text = Math.Max(0, (jugg.LicenseCounterOrig - regPhonesCount - pendingDeactivationCount))
 
             Select Case phId
-                Case Enums.PhoneStatus.OK
+                Case Enums.PhoneStatus.Registered
                     ' These hidden fields are what the unregister and demo AJAX calls send. They
                     ' are filled only for a phone in OK status.
                     hid_customerNumber.Value = jugg.CustomerNumber
@@ -676,7 +677,7 @@ Public Class licensing_default_license
                             pPageSettings.disable_td_start_have_no_license = True
                         End If
                     End If
-                Case Enums.PhoneStatus.none
+                Case Enums.PhoneStatus.NotSet
                     ' A phone not listed under the key is passed to UnregisterPhoneForceAdd when
                     ' both the key and LicID are known. It is then shown the expired panel with
                     ' the demo.
@@ -970,8 +971,8 @@ Public Class licensing_default_license
         sbScript.Append(nl & "var onClick___div_page_license_form_activate = function(e) {")
         ' Empty or blank values are reported locally, and no request is sent.
         sbScript.AppendFormat(nl & "  var cunr = $.trim($('#{0}').val()), lickey = $.trim($('#{1}').val());", tbox_customerNumber.ClientID, tbox_licenseKey.ClientID)
-        sbScript.AppendFormat(nl & "  if (!cunr || cunr=='') {{ showInfo({0}); return; }};", CInt(Enums.ResponseStatus.CU_NR_Empty))
-        sbScript.AppendFormat(nl & "  if (!lickey || lickey=='') {{ showInfo({0}); return; }};", CInt(Enums.ResponseStatus.LICENSE_KEY_Empty))
+        sbScript.AppendFormat(nl & "  if (!cunr || cunr=='') {{ showInfo({0}); return; }};", CInt(Enums.ResponseStatus.EmptyCustomerNumber))
+        sbScript.AppendFormat(nl & "  if (!lickey || lickey=='') {{ showInfo({0}); return; }};", CInt(Enums.ResponseStatus.EmptyLicenseKey))
 
         sbScript.Append(nl & "        enableSoftphoneApiStart();")
         sbScript.Append(nl & "        $(this).overlayButton();")

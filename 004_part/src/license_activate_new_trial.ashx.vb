@@ -20,7 +20,7 @@ Public Class license_activate_new_trial
 
         Dim doAction As New HelpersLicensing_2015.DoAction
         If doAction.HasBrandLicense(reqParams.scheme.GUID, reqParams.LicID, reqParams.LicID_Left) Then
-            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Main_Phone_already_licensed '2281
+            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Brand_has_already_a_key '2281
             GoTo SendResponse
         End If
 
@@ -37,12 +37,12 @@ Public Class license_activate_new_trial
         Dim planID As String = ""
 
         If Not Queries2.NinjaLicensing.SaveLicense(license.Licensing.UseInternRequest, license.customerGUID, "", "", "", customerNumber, email, reqParams.scheme.GUID, reqParams.BrandID, Now, newLicenseKey, 1, 1, True, Now, licenseExpires, softphoneUser, softphonePassword, planID) Then
-            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Database_error '2307
+            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Could_not_save_license_into_db '2307
             GoTo SendResponse
         End If
 
         'Generate APR Bytes
-        doAction.GenerateKeyAPR(newLicenseKey, Now, Enums.RegUnregReason.Activated_trial, responseStatus, aprBytes, errorMessage)
+        doAction.GenerateKeyAPR(newLicenseKey, Now, Enums.RegUnregReason.Register_Auto_Trial, responseStatus, aprBytes, errorMessage)
 
         If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
             'Register Phone

@@ -22,19 +22,19 @@ Public Class license_dalmetro_get_status
         Dim doAction As New HelpersLicensing_2015.DoAction
         Dim license_key As KeysLicense.Autoprovisioning.JugglerKey = doAction.GetActivationKey(reqParams.LicenseKey, reqParams.scheme.GUID)
         If license_key.LicenseKey = "" Then
-            responseStatus = Enums.ResponseStatus.Wrong_License_Key '2279
+            responseStatus = Enums.ResponseStatus.No_corresponding_license_found_into_db '2279
             GoTo SendResponse
         End If
         If Not license_key.IsActive Then
-            responseStatus = Enums.ResponseStatus.Inactive_license_key '3031
+            responseStatus = Enums.ResponseStatus.License_is_not_active '3031
             GoTo SendResponse
         End If
 
         Dim phoneStatus As Enums.PhoneStatus = LICID.GetPhoneStatus(license_key, reqParams.LicID, reqParams.LicID_Left)
-        If phoneStatus = Enums.PhoneStatus.Not_Registered Then
-            responseStatus = Enums.ResponseStatus.Phone_not_registered
+        If phoneStatus = Enums.PhoneStatus.NotSet Then
+            responseStatus = Enums.ResponseStatus.Activation_status_not_registered
         Else
-            responseStatus = Enums.ResponseStatus.Ok
+            responseStatus = Enums.ResponseStatus.Activation_status_registered
         End If
 
 SendResponse:

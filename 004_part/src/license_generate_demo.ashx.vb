@@ -30,7 +30,7 @@ Public Class license_generate_demo
 
         If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
             doAction.UnregisterPhone(requestJsn.LicenseKey, reqParams.LicID, reqParams.LicID_Left)
-            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Demo_key_is_generated '9201
+            responseStatus = HelpersAutoprov.Enums.ResponseStatus.Phone_deregisteration_succeeded '9201
         End If
 
 

@@ -43,12 +43,12 @@ Public Class license_register_dalmetro
 
             Dim activationDate As Date = New Date(1899, 12, 31)
             If Not Queries2.NinjaLicensing.SaveLicense(license.Licensing.UseInternRequest, license.customerGUID, "", "", "", customerNumber, email, reqParams.scheme.GUID, reqParams.BrandID, Now, newLicenseKey, 1, 1, False, Now, activationDate, dalmetro_kundenr, dalmetro_vertragid, softphoneUser) Then
-                responseStatus = HelpersAutoprov.Enums.ResponseStatus.Database_error '2307
+                responseStatus = HelpersAutoprov.Enums.ResponseStatus.Could_not_save_license_into_db '2307
                 GoTo SendResponse
             End If
 
             'Generate APR Bytes
-            doAction.GenerateKeyAPR(newLicenseKey, licenseDate, HelpersAutoprov.Enums.RegUnregReason.PARTNERPROVISIONING, responseStatus, aprBytes, errorMessage)
+            doAction.GenerateKeyAPR(newLicenseKey, licenseDate, HelpersAutoprov.Enums.RegUnregReason.Register_Auto_dalmeTro, responseStatus, aprBytes, errorMessage)
 
             If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
                 'Register Phone
@@ -60,18 +60,18 @@ Public Class license_register_dalmetro
         Else
             Dim license_key = doAction.GetActivationKey(reqParams.LicenseKey, reqParams.scheme.GUID)
             If license_key.LicenseKey = "" Then
-                responseStatus = HelpersAutoprov.Enums.ResponseStatus.Wrong_License_Key '2279
+                responseStatus = HelpersAutoprov.Enums.ResponseStatus.No_corresponding_license_found_into_db '2279
                 GoTo SendResponse
             End If
             If Not license_key.IsActive Then
-                responseStatus = HelpersAutoprov.Enums.ResponseStatus.Inactive_license_key '3031
+                responseStatus = HelpersAutoprov.Enums.ResponseStatus.License_is_not_active '3031
                 GoTo SendResponse
             End If
 
             HelpersAutoprov.Queries.Licensing.UpdatePhoneID(license_key.LicenseKey, reqParams.LicID_Left, reqParams.LicID)
 
             'Generate APR Bytes
-            doAction.GenerateKeyAPR(license_key.LicenseKey, licenseDate, Enums.RegUnregReason.PARTNERPROVISIONING, responseStatus, aprBytes, errorMessage)
+            doAction.GenerateKeyAPR(license_key.LicenseKey, licenseDate, Enums.RegUnregReason.Register_Auto_dalmeTro, responseStatus, aprBytes, errorMessage)
 
             If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
                 doAction.RegisterPhone(license_key.LicenseKey, reqParams.LicID, reqParams.LicID_Left)

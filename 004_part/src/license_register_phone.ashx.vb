@@ -30,11 +30,11 @@ Public Class license_register_phone
         Dim license As HelpersAutoprov.XLicense.Lic = HttpContext.Current.Application("Application_License")
         Dim reqParams As New HelpersLicenseForm.RequestUrlParams(HttpContext.Current.Request, 1033)
 
-        Dim tblLicensing As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.PhoneLicensing)
+        Dim tblLicensing As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
 
-        Dim tblImportsActivations As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.Imports_Activations)
+        Dim tblImportsActivations As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
 
-        Dim tblImportsUnregistration As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.Imports_Unregister)
+        Dim tblImportsUnregistration As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_logs)
 
         Dim kl As New KeysLicense(license.Licensing.TrialDays, "3800400887653800", tblLicensing, tblImportsActivations, tblImportsUnregistration)
 
@@ -43,12 +43,12 @@ Public Class license_register_phone
 
         Dim license_knr As KeysLicense.Autoprovisioning.JugglerKey = autoprov.GetJugglerKey(requestJsn.LicenseKey)
         If license_knr.LicenseKey = "" Then
-            DoResponse(Enums.ResponseStatus.Wrong_License_Key) '2279
+            DoResponse(Enums.ResponseStatus.No_corresponding_license_found_into_db) '2279
             Exit Sub
         End If
 
         If Not autoprov.CustomerNumberMatches(requestJsn.CustomerNumber, license_knr.CustomerNumber) Then
-            DoResponse(Enums.ResponseStatus.Wrong_CustomerNumber) '2023
+            DoResponse(Enums.ResponseStatus.Customer_does_not_match) '2023
             Exit Sub
         End If
 
@@ -61,12 +61,12 @@ Public Class license_register_phone
             If IsNumeric(str_brand_id) Then
                 allowedBrandID = CInt(str_brand_id)
             Else
-                DoResponse(Enums.ResponseStatus.Not_applicable_for_this_brand)     '2171
+                DoResponse(Enums.ResponseStatus.Scheme_brand_id_has_a_wrong_format)     '2171
                 Exit Sub
             End If
 
             If allowedBrandID < 0 Then
-                DoResponse(Enums.ResponseStatus.Trying_to_regsiter_a_brand_Key_on_a_core_phone)
+                DoResponse(Enums.ResponseStatus.Scheme_brand_id_has_a_negative_value)
                 Exit Sub
             End If
 
@@ -83,12 +83,12 @@ Public Class license_register_phone
             Next
 
             If Not allowedBrandIDs.Contains(license_knr.BrandID) Then
-                DoResponse(Enums.ResponseStatus.AOH_license_key_used_for_other_brand) '2277
+                DoResponse(Enums.ResponseStatus.Brand_id_is_not_authorized) '2277
                 Exit Sub
             End If
         Else
             If license_knr.SchemeGUID <> reqParams.scheme.GUID Then
-                DoResponse(Enums.ResponseStatus.Key_not_for_this_scheme) '2151
+                DoResponse(Enums.ResponseStatus.Scheme_does_not_match) '2151
                 Exit Sub
             End If
         End If
@@ -99,9 +99,9 @@ Public Class license_register_phone
 
         Dim allow_More_licenses As Boolean = "1" = HelpersAutoprov.PhoneParams.GetAprParamValue(reqParams.schemeParams, "\CompilerValue\DontCheckLicenseCount")
         Dim response_status As HelpersAutoprov.Enums.ResponseStatus = autoprov.CheckRegisterPhone(license_knr.CustomerNumber, license_knr.LicenseKey, reqParams.LicID, allow_More_licenses)
-        If response_status = Enums.ResponseStatus.Phone_is_already_registered Or
-                response_status = Enums.ResponseStatus.Phone_is_already_registered_SN Or
-                response_status = Enums.ResponseStatus.Phone_already_with_other_SN Then
+        If response_status = Enums.ResponseStatus.Phone_already_registered Or
+                response_status = Enums.ResponseStatus.Phone_reregisteration_succeeded Or
+                response_status = Enums.ResponseStatus.Phone_new_registeration_succeeded Then
 
             Dim hlr As New HelpersLicensing_2015.DoAction
 
@@ -109,7 +109,7 @@ Public Class license_register_phone
             If license.customerGUID = "6147583a1be845a5b015058a12f2844c" Then
                 activationDate = Now
             End If
-            hlr.GenerateKeyAPR(license_knr.LicenseKey, activationDate, Enums.RegUnregReason.LICENSEPROVISIONING, response_status, aprBytes, errorMessage)
+            hlr.GenerateKeyAPR(license_knr.LicenseKey, activationDate, Enums.RegUnregReason.Register_Manual, response_status, aprBytes, errorMessage)
 
             If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
                 hlr.RegisterPhone(license_knr.LicenseKey, reqParams.LicID, reqParams.LicID_Left)

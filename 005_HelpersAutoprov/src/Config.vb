@@ -93,7 +93,7 @@ Public Class Config
         Try
             ' System_GetFilePath leaves this drive-letter path unchanged, so the file read is the
             ' same one written above.
-            ds.ReadXml(Common.System_GetFilePath(appDataPath))
+            ds.ReadXml(New StringReader(File.ReadAllText(Common.System_GetFilePath(appDataPath))))
         Catch
             success = False
         End Try

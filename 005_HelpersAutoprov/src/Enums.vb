@@ -105,6 +105,8 @@ Public Class Enums
         Activation_status_not_registered = 5001
 
         '9xxx
+        'the licence page counts a status above this one as success
+        _9000 = 9000
         <Description("ENUMSTR_Phone_new_registeration_succeeded")>
         Phone_new_registeration_succeeded = 9001
         <Description("ENUMSTR_Phone_already_registered")>
@@ -199,6 +201,17 @@ Public Class Enums
         Banned = 2
         test_waitingActivation = 3
         pending_deactivation = 4
+    End Enum
+
+    ''' <summary>
+    ''' The softphone's licence import result, which it passes to the licence page's
+    ''' fnPhoneLicCheck(lir).
+    ''' </summary>
+    Public Enum Lir
+        Ok = 0
+        Lir_BadBrandName = 1
+        Lir_BadInstallationDate = 2
+        Lir_SetupCorrupt = 3
     End Enum
 
 #End Region

@@ -532,7 +532,7 @@ Public Class Params
         Next
 
         Dim sb As New StringBuilder
-        sb.Append("\SkipList")
+        sb.Append("\SkipList=")
         For Each np As STRUCT_PARAM In newSkip
             sb.AppendFormat("{0}={1}{2}", np.paramName, np.paramValue, "::")
         Next

@@ -100,6 +100,10 @@ Public Class Service
                         rc = Services.Service.tmp_show_bps
                     Case "tmp_get_anything"
                         rc = Services.Service.tmp_get_anything
+                    Case "set_app_configuration"
+                        rc = Services.Service.set_app_configuration
+                    Case "validate_acs"
+                        rc = Services.Service.validate_acs
                     ' Any unknown first item, including a misspelled name or one with "=value",
                     ' becomes a software pack download rather than NotSet.
                     Case Else

@@ -39,6 +39,8 @@ Public Class Services
         tmp_show_profiles
         tmp_show_bps
         tmp_get_anything
+        set_app_configuration
+        validate_acs
 
     End Enum
 

@@ -10,7 +10,7 @@ Public Class SystemConfig
         Dim success As Boolean = False
         Dim ds As New DataSet
         ' A missing or unreadable file throws from ReadXml, as nothing here catches it.
-        ds.ReadXml(GetXmlPath(WC_CONFIG_DATA_PATH))
+        ds.ReadXml(New IO.StringReader(IO.File.ReadAllText(GetXmlPath(WC_CONFIG_DATA_PATH))))
         Dim dt As DataTable
         Dim row As DataRow
         Dim value As String, varId As String

@@ -30,7 +30,7 @@ Friend Class XmlParamsReader
 
         Dim ds As New DataSet
         Try
-            ds.ReadXml(paramsPath)
+            ds.ReadXml(New StringReader(File.ReadAllText(paramsPath)))
         Catch ex As Exception
             ' A missing or invalid file leaves an empty DataSet, never Nothing.
             err = ex.Message

@@ -92,9 +92,9 @@ Public NotInheritable Class Common
         Return False
     End Function
 
-    ''' <summary>Decodes Base64 text to a string in the given encoding; throws on input that is not Base64.</summary>
+    ''' <summary>Decodes Base64 text to a string in the given encoding; Nothing decodes to ""; throws on input that is not Base64.</summary>
     Public Shared Function Base64Decode(ByVal text As String, Optional ByVal coding As Base64Coding = Base64Coding.UTF8) As String
-        Return System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(text))
+        Return System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(If(text, "")))
     End Function
 
 End Class

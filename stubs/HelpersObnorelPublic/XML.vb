@@ -11,13 +11,17 @@ Public NotInheritable Class XML
     ''' </summary>
     Public Shared Sub SetNodeValue(ByVal xmlFilePath As String, ByVal selector As String, ByVal value As String)
         Dim doc As New XmlDocument
-        doc.Load(xmlFilePath)
+        Using fs As New IO.FileStream(xmlFilePath, IO.FileMode.Open, IO.FileAccess.Read)
+            doc.Load(fs)
+        End Using
         Dim field As XmlNode = doc.DocumentElement.SelectSingleNode(selector)
         If field Is Nothing Then Return
         Dim valueNode As XmlNode = field.SelectSingleNode("value")
         If valueNode Is Nothing Then valueNode = field.AppendChild(doc.CreateElement("value"))
         valueNode.InnerText = value
-        doc.Save(xmlFilePath)
+        Using fs As New IO.FileStream(xmlFilePath, IO.FileMode.Create)
+            doc.Save(fs)
+        End Using
     End Sub
 
     ''' <summary>Builds an XML answer and writes it to the current response.</summary>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="license_activate_new_trial" %>

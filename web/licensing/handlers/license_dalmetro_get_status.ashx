@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="license_dalmetro_get_status" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="license_generate_demo" %>
