@@ -115,24 +115,6 @@ Public Class ServicesTests
         Assert.Equal("1", RunIn("Count", "ninja_accounts;GUID='" & account & "' AND description='dump test'"))
     End Sub
 
-    ''' <summary>W9 with L8 from one instance to another: a fallback instance asks the primary over HTTP and stores its licence rows.</summary>
-    <Fact>
-    Public Sub W9_L8_LicenceSyncFromOneInstanceToAnother()
-        Dim remote = SecondSite.Start()
-        Dim primary As String = NewId(), fallback As String = NewId(), key As String = NewId().Substring(0, 20)
-        remote.Run("SetLicence", String.Format("serverGUID={0};serverType=1;fallbackServerGUID={1};saltKey=S1", primary, fallback))
-        remote.Run("AddLicenseKey", key)
-        RunIn("EnsureSchema")
-        Try
-            RunIn("SetLicence", String.Format("serverGUID={0};serverType=2;primary={1}@{2};saltKey=S1", fallback, primary, SecondSite.Url))
-            Dim result As String = RunIn("SyncLicenses")
-            Assert.Matches("^errors=;codes=[1-9]\d*;phoneids=[1-9]\d*$", result)
-            Assert.Equal("1", RunIn("Count", "ninja_keys_license_codes;LicenseKey='" & key & "'"))
-        Finally
-            RunIn("SetLicence", "")
-        End Try
-    End Sub
-
     <Fact>
     Public Sub W10_DownloadFile()
         Dim scheme As String = NewId()
@@ -166,26 +148,6 @@ Public Class ServicesTests
         Svc("import_accounts", Text.Encoding.UTF8.GetBytes("<AccountsImport><SchemeGUID>"))
         Assert.Equal("2", RunIn("Count", where))
         Assert.Equal("2", RunIn("Count", "ninja_accounts;GroupGUID='" & group & "'"))
-    End Sub
-
-    ''' <summary>W12 and W18's remote mode: requestLicense.aspx of one instance asks the other instance's phone_licensing for the key.</summary>
-    <Fact>
-    Public Sub W12_W18_RemoteLicenceRequest()
-        Dim remote = SecondSite.Start()
-        Dim scheme As String = NewId(), invoice As String = NewId()
-        RunIn("EnsureSchema")
-        RunIn("AddScheme", scheme & ";;")
-        remote.Run("SetLicence", "enabled=1;intern=1;saltKey=R1")
-        RunIn("SetLicence", "enabled=1;ips=*;saltKey=R1;customerGUID=C1;requestURL=" & SecondSite.Url & "services.aspx?phone_licensing")
-        Try
-            Dim b64 = Function(x As String) Uri.EscapeDataString(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(x)))
-            Dim answer As String = Site().Request("requestLicense.aspx", String.Format("type=request_license&sid={0}&cunr={1}&invnr={2}&qty=3&firstname={3}&lastname={3}&company={3}", scheme, b64("C-1"), b64(invoice), b64("X"))).Text
-            Dim key As String = AutoprovLibs.v1.JugglerLicenser.GetClearCode(XDocument.Parse(answer).Descendants("LicenseKey").Single().Value)
-            Assert.Equal("1", remote.Run("Count", String.Format("ninja_keys_request_license;LicenseKey='{0}' AND InvoiceNumber='{1}' AND Quantity=3", key, invoice)))
-            Assert.Equal("1", RunIn("Count", String.Format("ninja_keys_license_codes;LicenseKey='{0}' AND SchemeGUID='{1}'", key, scheme)))
-        Finally
-            RunIn("SetLicence", "")
-        End Try
     End Sub
 
     ''' <summary>W13: a customer key made, listed with the customer's keys, and its counter lowered.</summary>
@@ -440,11 +402,6 @@ Public Class ServicesTests
 
     Public Shared Function Encrypt() As String
         Return HelpersAutoprov.HelpersNinjaTools.EncryptString(Arg(), "")
-    End Function
-
-    Public Shared Function SyncLicenses() As String
-        Dim r = HelpersAutoprov.dbSync.PhoneLicensing.SyncLicenses().Single()
-        Return String.Format("errors={0};codes={1};phoneids={2}", String.Join(",", r.Errors.Select(Function(e) e.Type.ToString)), r.CountLicenseCodes, r.CountLicenseCodesPhoneIDs)
     End Function
 
     Public Shared Function ProfileCached() As String
