@@ -6,7 +6,7 @@
     <meta http-equiv="X-UA-Compatible" content="IE=edge" />
     <title>License</title>
     <link rel="stylesheet" href="license.css" />
-    <script src="jquery.min.js"></script>
+    <script src="../../node_modules/jquery/dist/jquery.min.js"></script>
     <script src="license.js"></script>
 </head>
 <body>
