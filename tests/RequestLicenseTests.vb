@@ -83,6 +83,8 @@ Public Class RequestLicenseTests
             Assert.Equal("321", ErrorCode(RequestQuery("rltest_active", "7107-1002", "INV-1002", "")))
             Assert.Equal("211", ErrorCode("type=remove_license&aid=-"))
             Assert.Equal("353", ErrorCode(RequestQuery("rltest_active", "7107-1002", "INV-1002").Replace("&invnr=", "&invnr=%21%21")))
+            Assert.Equal("301", ErrorCode(RequestQuery("rltest_active", "", "INV-1002")))
+            Assert.Equal("311", ErrorCode(RequestQuery("rltest_active", "7107-1002", "")))
             Assert.Equal("111", ErrorCode(RequestQuery("", "7107-1002", "INV-1002")))
             Dim x As XElement = Answer(RequestQuery("rltest_unknown", "7107-1002", "INV-1002"))
             Assert.Equal("501", x.Element("ErrorCode").Value)
