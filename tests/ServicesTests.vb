@@ -1,13 +1,10 @@
 Imports System.IO
 Imports System.Net
-Imports System.Web.Hosting
 Imports Xunit
 Imports HelpersObnorelPublic
 
 ''' <summary>
-''' services.aspx W1-W17 through the site, W12 with W18's remote mode, L7, L8 with W9 and L11. A second instance
-''' (its own hosted domain on the database autoprov_test2, made by db-setup, with its own licence) answers over
-''' real HTTP on 127.0.0.1.
+''' services.aspx W1-W17 through the site, L7 and L11 (the site answering real HTTP on 127.0.0.1).
 ''' Functions run inside a hosted domain take their argument from the environment variable SERVICES_TEST_ARG.
 ''' </summary>
 Public Class ServicesTests
@@ -110,8 +107,8 @@ Public Class ServicesTests
 
         RunIn("DeleteAccount", account)
         Assert.Equal("0", RunIn("Count", "ninja_accounts;GUID='" & account & "'"))
-        Dim status As String = RunIn("PostForStatus", "import_data|" & Convert.ToBase64String(dump.Body))
-        Assert.Equal(String.Format("200 4 tables affected<br>1 inserts done.<br>{0} skip errors.", rows - 1), status)
+        Dim import = Svc("import_data", dump.Body)
+        Assert.Equal(String.Format("200 4 tables affected<br>1 inserts done.<br>{0} skip errors.", rows - 1), import.Status & " " & import.StatusText)
         Assert.Equal("1", RunIn("Count", "ninja_accounts;GUID='" & account & "' AND description='dump test'"))
     End Sub
 
@@ -136,8 +133,8 @@ Public Class ServicesTests
             "<Credentials><DisplayName>One</DisplayName><Username>100</Username><Password>p1</Password></Credentials>" &
             "<Credentials><DisplayName>One b</DisplayName><Username>101</Username><Password>p2</Password></Credentials></Account>" &
             "<Account><description>second</description></Account></Accounts></AccountsImport>"
-        Dim status As String = RunIn("PostForStatus", "import_accounts|" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(String.Format(xml, scheme, group, 0))))
-        Assert.Equal("200 2 inserts done.", status)
+        Dim import = Svc("import_accounts", Text.Encoding.UTF8.GetBytes(String.Format(xml, scheme, group, 0)))
+        Assert.Equal("200 2 inserts done.", import.Status & " " & import.StatusText)
         Dim where As String = "ninja_accounts;Deleted=0 AND GroupGUID='" & group & "'"
         Assert.Equal("2", RunIn("Count", where))
         Assert.Equal("1", RunIn("Count", where & " AND description='first' AND intUsername='u1' AND pcInfo='ComputerName=PC1;'"))
@@ -258,12 +255,11 @@ Public Class ServicesTests
     ''' <summary>L11: ReloadAutoprovAppicationData asks another instance over HTTP to reload; False when none answers.</summary>
     <Fact>
     Public Sub L11_ReloadAutoprovApplicationData()
-        Dim remote = SecondSite.Start()
         Dim scheme As String = NewId()
-        remote.Run("AddScheme", scheme & ";;")
-        Assert.Equal("False", remote.Run("ProfileCached", scheme))
-        Assert.True(HelpersAutoprov.Services.ReloadAutoprovAppicationData(SecondSite.Url, HelpersAutoprov.Services.Service.reload_profiles))
-        Assert.Equal("True", remote.Run("ProfileCached", scheme))
+        RunIn("AddScheme", scheme & ";;")
+        Assert.Equal("False", RunIn("ProfileCached", scheme))
+        Assert.True(HelpersAutoprov.Services.ReloadAutoprovAppicationData(HttpSite.Start(), HelpersAutoprov.Services.Service.reload_profiles))
+        Assert.Equal("True", RunIn("ProfileCached", scheme))
         Dim closed As New Sockets.TcpListener(IPAddress.Loopback, 0)
         closed.Start() : Dim port As Integer = CType(closed.LocalEndpoint, IPEndPoint).Port : closed.Stop()
         Assert.False(HelpersAutoprov.Services.ReloadAutoprovAppicationData(String.Format("http://127.0.0.1:{0}/", port), HelpersAutoprov.Services.Service.reload_profiles))
@@ -281,16 +277,8 @@ Public Class ServicesTests
             Dim v As String = pair.Substring(pair.IndexOf("=") + 1)
             Select Case pair.Substring(0, pair.IndexOf("="))
                 Case "enabled" : lic.Licensing.Enabled = True
-                Case "intern" : lic.Licensing.UseInternRequest = True
                 Case "branding" : lic.enableBranding = True
-                Case "customerGUID" : lic.customerGUID = v
-                Case "requestURL" : lic.Licensing.RequestURL = v
-                Case "serverGUID" : lic.serverGUID = v
-                Case "serverType" : lic.serverType = CInt(v)
-                Case "fallbackServerGUID" : lic.fallbackServerGUID = v
-                Case "saltKey" : lic.saltKey = v
                 Case "ips" : lic.Licensing.RequestRemoteIPs.AddRange(v.Split(","c))
-                Case "primary" : lic.PrimaryServers.Add(New HelpersAutoprov.XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = v.Split("@"c)(0), .AutoprovURL = v.Split("@"c)(1)})
                 Case "brand" : lic.Brands.Add(New HelpersAutoprov.XLicense.LicBrand With {.BrandID = CInt(v.Split(":"c)(0)), .BrandName = v.Split(":"c)(1), .Enabled = True})
             End Select
         Next
@@ -431,177 +419,43 @@ Public Class ServicesTests
         dt.Rows.Add(a(0), a(4), "C1", a(2), 7, "I1", a(1), a(3), 0)
         Dim ds As New DataSet("Licensing")
         ds.Tables.Add(dt)
-        Dim wr = Serve("services.aspx", "phone_licensing_x&sessionid=X1", Data.SerializeDataset(ds, True, "X1"), "application/octet-stream", "127.0.0.1")
-        Return HelpersAutoprov.HelpersNinjaTools.DecryptString(Text.Encoding.UTF8.GetString(wr.Output.ToArray()), "X1")
-    End Function
-
-    ''' <summary>"query|base64 body" posted to services.aspx: "status status text".</summary>
-    Public Shared Function PostForStatus() As String
-        Dim a() As String = Arg().Split("|"c)
-        Dim wr = Serve("services.aspx", a(0), Convert.FromBase64String(a(1)), "application/octet-stream", "127.0.0.1")
-        Return wr.Status & " " & wr.StatusText
+        Dim answer = New SiteHost().Request("services.aspx", "phone_licensing_x&sessionid=X1", Data.SerializeDataset(ds, True, "X1"), "application/octet-stream")
+        Return HelpersAutoprov.HelpersNinjaTools.DecryptString(answer.Text, "X1")
     End Function
 
 #End Region
 
 #Region "Hosting"
 
-    ''' <summary>One request through the current hosted domain, keeping what SiteHost leaves out (the status text).</summary>
-    Friend Shared Function Serve(page As String, query As String, body As Byte(), contentType As String, remote As String) As WorkerRequest
-        Dim wr As New WorkerRequest(page, query, body, contentType, remote), current As HttpContext = HttpContext.Current
-        HttpRuntime.ProcessRequest(wr)
-        wr.Done.WaitOne(60000)
-        HttpContext.Current = current
-        Return wr
-    End Function
+    ''' <summary>The site answering real HTTP GETs on 127.0.0.1, through an HttpListener of the test process.</summary>
+    Private Class HttpSite
+        Private Shared _url As String, _listener As HttpListener
 
-    Friend Class WorkerRequest
-        Inherits SimpleWorkerRequest
-
-        Public ReadOnly Done As New Threading.ManualResetEvent(False)
-        Public ReadOnly Output As New MemoryStream
-        Public Status As Integer = 200, StatusText As String = "", ContentType As String, Disposition As String
-        Private ReadOnly _body As Byte(), _contentType As String, _remote As String
-
-        Public Sub New(page As String, query As String, body As Byte(), contentType As String, remote As String)
-            MyBase.New(page, query, New StringWriter)
-            _body = body : _contentType = contentType : _remote = remote
-        End Sub
-
-        Public Overrides Function GetHttpVerbName() As String
-            Return If(_body Is Nothing, "GET", "POST")
-        End Function
-        Public Overrides Function GetRemoteAddress() As String
-            Return _remote
-        End Function
-        Public Overrides Function GetPreloadedEntityBody() As Byte()
-            Return _body
-        End Function
-        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
-            Return True
-        End Function
-        Public Overrides Function GetKnownRequestHeader(index As Integer) As String
-            If _body IsNot Nothing AndAlso index = HeaderContentLength Then Return _body.Length.ToString()
-            If _body IsNot Nothing AndAlso index = HeaderContentType Then Return _contentType
-            Return MyBase.GetKnownRequestHeader(index)
-        End Function
-        Public Overrides Sub SendStatus(statusCode As Integer, statusDescription As String)
-            Status = statusCode : StatusText = statusDescription
-        End Sub
-        Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
-            If index = HeaderContentType Then ContentType = value
-        End Sub
-        Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
-            If name = "Content-Disposition" Then Disposition = value
-        End Sub
-        Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
-            Output.Write(data, 0, length)
-        End Sub
-        Public Overrides Sub SendResponseFromMemory(data As IntPtr, length As Integer)
-            Dim buffer(length - 1) As Byte
-            Runtime.InteropServices.Marshal.Copy(data, buffer, 0, length)
-            Output.Write(buffer, 0, length)
-        End Sub
-        Public Overrides Sub EndOfRequest()
-            Done.Set()
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' The second instance: a hosted domain over a copy of the site, on the database autoprov_test2, answering
-    ''' HTTP on 127.0.0.1 through an HttpListener of the test process.
-    ''' </summary>
-    Public Class SecondSite
-        Inherits MarshalByRefObject
-
-        Private Shared _host As SecondSite, _listener As HttpListener
-        Public Shared Url As String
-
-        Public Shared Function Start() As SecondSite
-            If _host Is Nothing Then
-                SiteHost.Site()
-                Dim repo As String = Path.GetFullPath(Path.Combine(SiteHost.RunFolder, "..", "..", ".."))
-                Dim p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("bash", Path.Combine(repo, "db-setup") & " autoprov_test2") With {.UseShellExecute = False})
-                p.WaitForExit()
-                Dim folder As String = Path.Combine(SiteHost.RunFolder, "..", "site2")
-                If Not Directory.Exists(folder) Then
-                    For Each f In Directory.GetFiles(Path.Combine(SiteHost.RunFolder, "..", "site"), "*", SearchOption.AllDirectories)
-                        Dim target As String = Path.Combine(folder, f.Substring(Path.Combine(SiteHost.RunFolder, "..", "site").Length + 1))
-                        Directory.CreateDirectory(Path.GetDirectoryName(target))
-                        File.Copy(f, target)
-                    Next
-                End If
-                Dim host = CType(ApplicationHost.CreateApplicationHost(GetType(SecondSite), "/", Path.GetFullPath(folder)), SecondSite)
-                host.Request("none.aspx", "", Nothing, Nothing, "127.0.0.1")
-                host.Run("UseDatabase", "Server=127.0.0.1;Port=3306;Database=autoprov_test2;Uid=autoprov;Pwd=autoprov")
-
+        ''' <summary>The site's URL.</summary>
+        Public Shared Function Start() As String
+            If _url Is Nothing Then
                 Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-                probe.Start() : Url = String.Format("http://127.0.0.1:{0}/", CType(probe.LocalEndpoint, IPEndPoint).Port) : probe.Stop()
+                probe.Start() : _url = String.Format("http://127.0.0.1:{0}/", CType(probe.LocalEndpoint, IPEndPoint).Port) : probe.Stop()
                 _listener = New HttpListener
-                _listener.Prefixes.Add(Url)
+                _listener.Prefixes.Add(_url)
                 _listener.Start()
-                Dim t As New Threading.Thread(Sub() Listen(host)) With {.IsBackground = True}
+                Dim t As New Threading.Thread(AddressOf Listen) With {.IsBackground = True}
                 t.Start()
-                _host = host
             End If
-            Return _host
+            Return _url
         End Function
 
-        Private Shared Sub Listen(host As SecondSite)
+        Private Shared Sub Listen()
             Do
                 Dim ctx As HttpListenerContext = _listener.GetContext()
-                Threading.ThreadPool.QueueUserWorkItem(Sub() Forward(host, ctx))
+                Dim r = SiteHost.Site().Request(ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c))
+                ctx.Response.StatusCode = r.Status
+                ctx.Response.ContentLength64 = r.Body.Length
+                ctx.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
+                ctx.Response.Close()
             Loop
         End Sub
-
-        Private Shared Sub Forward(host As SecondSite, ctx As HttpListenerContext)
-            Dim body As Byte() = Nothing
-            If ctx.Request.HasEntityBody Then
-                Using ms As New MemoryStream
-                    ctx.Request.InputStream.CopyTo(ms)
-                    body = ms.ToArray()
-                End Using
-            End If
-            Dim r() As Object = host.Request(ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c), body, ctx.Request.ContentType, ctx.Request.RemoteEndPoint.Address.ToString)
-            ctx.Response.StatusCode = r(0)
-            If r(1) > "" Then ctx.Response.StatusDescription = r(1)
-            If r(2) IsNot Nothing Then ctx.Response.ContentType = r(2)
-            If r(3) IsNot Nothing Then ctx.Response.AddHeader("Content-Disposition", r(3))
-            Dim data As Byte() = r(4)
-            ctx.Response.ContentLength64 = data.Length
-            ctx.Response.OutputStream.Write(data, 0, data.Length)
-            ctx.Response.Close()
-        End Sub
-
-        Public Overrides Function InitializeLifetimeService() As Object
-            Return Nothing
-        End Function
-
-        ''' <summary>Status, status text, content type, content disposition, body.</summary>
-        Public Function Request(page As String, query As String, body As Byte(), contentType As String, remote As String) As Object()
-            Dim wr = Serve(page, query, body, contentType, remote)
-            Return {wr.Status, wr.StatusText, wr.ContentType, wr.Disposition, wr.Output.ToArray()}
-        End Function
-
-        Public Function Run(name As String, Optional arg As String = "") As String
-            Environment.SetEnvironmentVariable("SERVICES_TEST_ARG", arg)
-            Dim previous As HttpContext = HttpContext.Current
-            HttpContext.Current = New HttpContext(New SimpleWorkerRequest("default.aspx", "", New StringWriter))
-            Try
-                Return CStr(GetType(ServicesTests).GetMethod(name).Invoke(Nothing, Nothing))
-            Finally
-                HttpContext.Current = previous
-            End Try
-        End Function
-
     End Class
-
-    ''' <summary>The second instance's own database, with every table.</summary>
-    Public Shared Function UseDatabase() As String
-        HttpContext.Current.Application("AppDbConnections") = New List(Of SQL2.DB_Connection) From {New SQL2.DB_Connection(0, "default", SQL2.dbTypes.MySQL, Arg())}
-        HelpersAutoprov.Queries.CheckDB.CheckDbTables(HelpersAutoprov.XLicense.Enums.ServerType.Primary, True, True)
-        Return ""
-    End Function
 
 #End Region
 

@@ -69,9 +69,11 @@ Public Class SiteHost
     Public Function Request(page As String, Optional query As String = "", Optional body As Byte() = Nothing,
                             Optional contentType As String = Nothing, Optional remoteAddress As String = "127.0.0.1") As Response
         Dim wr As New TestWorkerRequest(page, query, body, contentType, remoteAddress)
+        Dim current As System.Web.HttpContext = System.Web.HttpContext.Current
         System.Web.HttpRuntime.ProcessRequest(wr)
         wr.Done.WaitOne(60000)
-        Return New Response With {.Status = wr.Status, .Body = wr.Output.ToArray(), .Headers = wr.Headers.ToString()}
+        System.Web.HttpContext.Current = current
+        Return New Response With {.Status = wr.Status, .StatusText = wr.StatusText, .Body = wr.Output.ToArray(), .Headers = wr.Headers.ToString()}
     End Function
 
     ''' <summary>Runs a Shared Function of the tests (no arguments, returns a String) inside the hosted
@@ -92,6 +94,7 @@ Public Class SiteHost
     <Serializable>
     Public Class Response
         Public Status As Integer
+        Public StatusText As String
         Public Body As Byte()
         Public Headers As String
         Public ReadOnly Property Text As String
@@ -107,7 +110,7 @@ Public Class SiteHost
         Public ReadOnly Done As New Threading.ManualResetEvent(False)
         Public ReadOnly Output As New MemoryStream
         Public ReadOnly Headers As New Text.StringBuilder
-        Public Status As Integer = 200
+        Public Status As Integer = 200, StatusText As String = ""
         Private ReadOnly _body As Byte(), _contentType As String, _remoteAddress As String, _page As String, _query As String
 
         Public Sub New(page As String, query As String, body As Byte(), contentType As String, remoteAddress As String)
@@ -154,6 +157,7 @@ Public Class SiteHost
         End Function
         Public Overrides Sub SendStatus(statusCode As Integer, statusDescription As String)
             Status = statusCode
+            StatusText = statusDescription
         End Sub
         Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
             Headers.AppendLine(GetKnownResponseHeaderName(index) & ": " & value)
