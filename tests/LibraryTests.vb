@@ -281,7 +281,7 @@ Public Class LibraryTests
                      Common.System_GetFilePath("ab"), Common.System_GetFilePath("")}
         Dim previous = HttpContext.Current
         Try
-            HttpContext.Current = New HttpContext(New PageRequest("/NinjaAutoprovEditor/admin/p.aspx"))
+            HttpContext.Current = New HttpContext(New SiteHost.TestWorkerRequest("NinjaAutoprovEditor/admin/p.aspx", "", Nothing, Nothing, "127.0.0.1"))
             Return String.Join("|", paths) & "|" & Common.GetAutoprovURL(Common.GetAutoprovUrlCaller.NinjaAutoprov) & "|" &
                 Common.GetAutoprovURL(Common.GetAutoprovUrlCaller.NinjaAutoprovEditor)
         Finally
@@ -289,24 +289,6 @@ Public Class LibraryTests
         End Try
     End Function
 
-    ''' <summary>A request for a page in a sub-folder (Mono's SimpleWorkerRequest takes all after the first "/" as path info).</summary>
-    Private Class PageRequest
-        Inherits Hosting.SimpleWorkerRequest
-        Private ReadOnly _path As String
-        Public Sub New(path As String)
-            MyBase.New("", "", New StringWriter)
-            _path = path
-        End Sub
-        Public Overrides Function GetUriPath() As String
-            Return _path
-        End Function
-        Public Overrides Function GetFilePath() As String
-            Return _path
-        End Function
-        Public Overrides Function GetPathInfo() As String
-            Return ""
-        End Function
-    End Class
 #End Region
 
 #Region "L14 resources"

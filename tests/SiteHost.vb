@@ -104,7 +104,7 @@ Public Class SiteHost
         End Property
     End Class
 
-    Private Class TestWorkerRequest
+    Friend Class TestWorkerRequest
         Inherits SimpleWorkerRequest
 
         Public ReadOnly Done As New Threading.ManualResetEvent(False)

@@ -8,15 +8,10 @@ Public Class Formatting
 
     ''' <summary>
     ''' Display form of a licence key: blocks of four characters joined by "-", so a 20-character
-    ''' key fills the 24 characters of the licence page's key box. JugglerLicenser.GetClearCode
-    ''' removes the dashes again.
+    ''' key fills the 24 characters of the licence page's key box.
     ''' </summary>
     Public Shared Function FormatCode(licenseKey As String) As String
-        Dim blocks As New List(Of String)
-        For i As Integer = 1 To Len(licenseKey) Step 4
-            blocks.Add(Mid(licenseKey, i, 4))
-        Next
-        Return String.Join("-", blocks)
+        Return AutoprovLibs.v1.JugglerLicenser.Formating.FormatCode(licenseKey)
     End Function
 
     ''' <summary>
