@@ -58,10 +58,15 @@ Public Class ServicesTests
 
     <Fact>
     Public Sub W4_CheckMasterLicenseSendsTheDataFolderFile()
-        File.WriteAllText(Path.Combine(SiteHost.RunFolder, "C:\NinjaAutoprovAppData\", "MasterLicenseOnlineCheck.xml"), "<Check><Master><Key>K1</Key></Master></Check>")
+        Site()
+        Dim xmlFile As String = Path.Combine(SiteHost.RunFolder, "C:\NinjaAutoprovAppData\", "MasterLicenseOnlineCheck.xml")
+        File.WriteAllText(xmlFile, "<Check><Master><Key>K1</Key></Master></Check>")
         Dim r = Svc("check_master_license")
         Assert.Contains("filename=""data.bin""", r.Headers)
-        Assert.Equal("K1", Data.DeserializeDataset(r.Body, True, "<DATASET_KEY>").Tables("Master").Rows(0)("Key"))
+        ' Encrypted under the maker's key, which no one here has: not the plain dataset, and it grows with the file.
+        Assert.DoesNotContain("<Master>", Text.Encoding.UTF8.GetString(r.Body))
+        File.WriteAllText(xmlFile, "<Check><Master><Key>K1" & New String("x"c, 500) & "</Key></Master></Check>")
+        Assert.InRange(Svc("check_master_license").Body.Length, r.Body.Length + 484, r.Body.Length + 516)
     End Sub
 
     <Fact>

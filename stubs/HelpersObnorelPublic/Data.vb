@@ -1,4 +1,6 @@
 ' Stand-in for the outside library HelpersObnorelPublic: only the members this program calls, written from its callers.
+' It does not have the maker's hidden key: what is encrypted under a placeholder key (written as <NAME>) it
+' cannot read, and DeserializeObject and DeserializeDataset give Nothing for such a key; ordinary keys work both ways.
 Imports System.Globalization
 Imports System.Reflection
 Imports System.Security.Cryptography
@@ -22,6 +24,7 @@ Public NotInheritable Class Data
 
     ''' <summary>Inverse of SerializeObject; Nothing when the bytes cannot be decrypted or read.</summary>
     Public Shared Function DeserializeObject(Of T)(ByVal data As Byte(), Optional ByVal encrypted As Boolean = False, Optional ByVal key As String = "") As T
+        If encrypted AndAlso IsPlaceholder(key) Then Return Nothing
         Try
             Using ms As New IO.MemoryStream(If(encrypted, Crypt(data, key, False), data))
                 Return CType(New XmlSerializer(GetType(T)).Deserialize(ms), T)
@@ -41,6 +44,7 @@ Public NotInheritable Class Data
 
     ''' <summary>Inverse of SerializeDataset.</summary>
     Public Shared Function DeserializeDataset(ByVal data As Byte(), Optional ByVal encrypted As Boolean = False, Optional ByVal key As String = "") As DataSet
+        If encrypted AndAlso IsPlaceholder(key) Then Return Nothing
         Dim ds As New DataSet
         Using ms As New IO.MemoryStream(If(encrypted, Crypt(data, key, False), data))
             ds.ReadXml(ms, XmlReadMode.ReadSchema)
@@ -108,6 +112,11 @@ Public NotInheritable Class Data
         Catch ex As Exception
             Return Nothing
         End Try
+    End Function
+
+    ''' <summary>A key written as &lt;NAME&gt;: the maker's hidden key, which this stand-in does not have.</summary>
+    Private Shared Function IsPlaceholder(ByVal key As String) As Boolean
+        Return key IsNot Nothing AndAlso key.Length > 2 AndAlso key.StartsWith("<") AndAlso key.EndsWith(">")
     End Function
 
     ''' <summary>
