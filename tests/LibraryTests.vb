@@ -90,7 +90,7 @@ Public Class LibraryTests
     ''' <summary>system.config made with its defaults and read; config.ini read, backed up, changed and saved; the connections converted.</summary>
     <Fact>
     Public Sub ConfigurationFilesJob()
-        Assert.Equal("True|C:\NinjaAutoprovAppData\Setups\|Ninja Autoprov|20,20,20,20,20|True|True|C:\NinjaAutoprovAppData\Setups\|" &
+        Assert.Equal("True|C:\NinjaAutoprovAppData\Setups\|Ninja Autoprov|20,20,20,20,20,20|True|True|C:\NinjaAutoprovAppData\Setups\|" &
                      "default|1|True|121|True",
                      SiteHost.Site().Run(T, "ConfigurationFilesRun"))
     End Sub
@@ -98,8 +98,8 @@ Public Class LibraryTests
     Public Shared Function ConfigurationFilesRun() As String
         Dim sysConfig As String = Path.Combine(DataFolder, "system.config")
         File.Delete(sysConfig)
-        Dim folder = "", title = "", accounts = 0, agents = 0, allLogs = 0, logs = 0, schemes = 0
-        Dim ok = Config.GetAppConfiguration(folder, title, accounts, agents, allLogs, 0, logs, schemes)
+        Dim folder = "", title = "", accounts = 0, agents = 0, allLogs = 0, groups = 0, logs = 0, schemes = 0
+        Dim ok = Config.GetAppConfiguration(folder, title, accounts, agents, allLogs, groups, logs, schemes)
         Dim sysFolder = ""
         Dim sysOk = SystemConfig.SetVariables(sysFolder, sysConfig)
 
@@ -113,7 +113,7 @@ Public Class LibraryTests
             conf.PollCounterTimer = 121
             Dim saved = AutoprovLibs.v2.Config.SaveConfig(conf)
             Dim reread = AutoprovLibs.v2.Config.GetConfig(True).PollCounterTimer
-            Return String.Join("|", ok, folder, title, String.Join(",", accounts, agents, allLogs, logs, schemes), File.Exists(sysConfig),
+            Return String.Join("|", ok, folder, title, String.Join(",", accounts, agents, allLogs, groups, logs, schemes), File.Exists(sysConfig),
                                sysOk, sysFolder, conf.dbConnections(0).ID, conns.Count, saved, reread,
                                File.ReadAllText(backup) = original)
         Finally

@@ -11,7 +11,8 @@ Public Class ParamsTests
     <Fact>
     Public Sub ParameterListsJob()
         Assert.Equal("\SkipList=\DesktopSharing\Enabled=NEVER::\Tapi\Enabled=NEVER|\DesktopSharing\Enabled=0|\Tapi\Enabled=0|\WebApp\Url=http://prov.example/|#14#" &
-                     "\Tapi\Enabled=1|\SkipList=\Tapi\Enabled=EXISTS::\P2PEncryption\Enabled=NEVER|\Custom=x|\Url=http://prov.example/",
+                     "\Tapi\Enabled=1|\SkipList=\Tapi\Enabled=EXISTS::\P2PEncryption\Enabled=NEVER|\Custom=x|\Url=http://prov.example/#" &
+                     "\SkipList=\Tapi\Enabled=NEVER::\P2PEncryption\Enabled=EXISTS|",
                      SiteHost.Site().Run(T, "ParameterListsRun"))
     End Sub
 
@@ -29,7 +30,11 @@ Public Class ParamsTests
             Dim apr = PhoneParams.GetDbAprParams("\Tapi\Enabled=0" & NL & "\SkipList=\Tapi\Enabled=NEVER::\P2PEncryption\Enabled=NEVER",
                                                  "\Tapi\Enabled=1" & NL & "\Url=%license_prov_uri%", "\Custom=x")
             PhoneParams.SetAprSkipValue(apr, Params.GetParamString(Params.Parameter.Tapi__Enabled, False), Enums.SkipListValue.Exists)
-            Return RegularExpressions.Regex.Replace(merged, "::[^:|]*=ALWAYS", "") & "#" & always & "#" & PhoneParams.SerializeAprParams(apr)
+
+            ' a skip list that SetSkipValue made, read back alone
+            Dim skip = "\SkipList=\Tapi\Enabled=NEVER"
+            Params.SetSkipValue(skip, "\P2PEncryption\Enabled", "EXISTS", True)
+            Return RegularExpressions.Regex.Replace(merged & "#" & always & "#" & PhoneParams.SerializeAprParams(apr) & "#" & Params.getParams(skip, "", ""), "::[^:|]*=ALWAYS", "")
         Finally
             app("Application_License") = New XLicense.Lic()
         End Try
@@ -59,7 +64,7 @@ Public Class ParamsTests
         Dim skip = "\SkipList=\A=ALWAYS::\B=NEVER"
         Params.SetSkipValue(skip, "\B", "EXISTS", False)
         Params.SetSkipValue(skip, "\C", "NOEXISTS", True)
-        Assert.Equal("\SkipList=\A=ALWAYS::\B=EXISTS::\C=NOEXISTS::", skip)
+        Assert.Equal("\SkipList=\A=ALWAYS::\B=EXISTS::\C=NOEXISTS", skip)
 
         ' OverwriteParams merges both skip lists (new entries win) into one "\SkipList=" entry
         Assert.Equal("\SkipList=\B=NEVER::\A=ALWAYS|\B=2|\C=3|\A=1|",

@@ -9,9 +9,11 @@ Public Class Global_asax
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_NinjaToolsHelper", False)
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_License", False)
         Dim lic As HelpersAutoprov.XLicense.Lic = Application("Application_License")
-        HelpersAutoprov.Queries.CheckDB.CheckDbTables(lic.serverType, lic.Licensing.Enabled, lic.Licensing.UseInternRequest)
-        HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()
-        HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()
+        If AutoprovLibs.v2.Config.GetConfig(False).AppCheckDB Then
+            HelpersAutoprov.Queries.CheckDB.CheckDbTables(lic.serverType, lic.Licensing.Enabled, lic.Licensing.UseInternRequest)
+            HelpersAutoprov.Queries.CheckDB.CheckDefaultConfig()
+            HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()
+        End If
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_Profiles", False)
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_BrandParamSalts", False)
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_PollData", False)

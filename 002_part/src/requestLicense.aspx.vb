@@ -475,12 +475,12 @@ Partial Class licenseRequest
         request.ContentLength = buffer.Length
         request.Timeout = 30000
         request.ReadWriteTimeout = 30000
-        Dim requestStream As Stream = request.GetRequestStream()
-        ' Write the data to be posted to the Request Stream
-        requestStream.Write(buffer, 0, buffer.Length)
-        requestStream.Flush()
-        requestStream.Close()
         Try
+            Dim requestStream As Stream = request.GetRequestStream()
+            ' Write the data to be posted to the Request Stream
+            requestStream.Write(buffer, 0, buffer.Length)
+            requestStream.Flush()
+            requestStream.Close()
             Dim response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
             If Not response Is Nothing Then
                 If response.StatusCode = HttpStatusCode.OK Then
@@ -497,9 +497,8 @@ Partial Class licenseRequest
 
         Catch ex As WebException
             ' We cannot reach the other server with our request, return message which tells it.
-            Dim _QS As New licenseRequest.QueryString("")
-            _QS.QueryStringError = licenseRequest.QueryString.Error.Remote_server_not_accessible_500
-            ResponseXML(_QS)
+            Dim notAccessible As licenseRequest.QueryString.Error = licenseRequest.QueryString.Error.Remote_server_not_accessible_500
+            responseString = String.Format("error;{0};{1}", CInt(notAccessible), notAccessible)
 
         End Try
         Return responseString

@@ -400,9 +400,9 @@ Public Class licensing_default_license
         ' The suffix is dropped only for exactly 1. For example, 2 days 1 hour 5 minutes ahead
         ' gives args {2, pt_pluralDays, 1, "", 5, pt_pluralMinutes}, matching placeholders {0} to
         ' {5} of the format text.
-        d1 = IIf(ts.Days = 1, "", pt_pluralDays)
-        h1 = IIf(ts.Hours = 1, "", pt_pluralHours)
-        m1 = IIf(ts.Minutes = 1, "", pt_pluralMinutes)
+        d1 = IIf(Math.Abs(ts.Days) = 1, "", pt_pluralDays)
+        h1 = IIf(Math.Abs(ts.Hours) = 1, "", pt_pluralHours)
+        m1 = IIf(Math.Abs(ts.Minutes) = 1, "", pt_pluralMinutes)
 
         ' The display uses magnitudes because an expired trial gives negative parts: an expiry 2
         ' days 3 hours ago shows as 2 and 3. Days, Hours and Minutes of one TimeSpan share a sign.

@@ -31,7 +31,7 @@ Public Class license_dalmetro_get_status
         End If
 
         Dim phoneStatus As Enums.PhoneStatus = LICID.GetPhoneStatus(license_key, reqParams.LicID, reqParams.LicID_Left)
-        If phoneStatus = Enums.PhoneStatus.NotSet Then
+        If phoneStatus = Enums.PhoneStatus.NotSet OrElse phoneStatus = Enums.PhoneStatus.Unregistered Then
             responseStatus = Enums.ResponseStatus.Activation_status_not_registered
         Else
             responseStatus = Enums.ResponseStatus.Activation_status_registered

@@ -11,7 +11,7 @@ Public Class Config
                                                ByRef pageTitle As String, _
                                                ByRef countAccounts As Integer, _
                                                ByRef countAgents As Integer, _
-                                               ByRef countAllLogs As Integer, ByVal countGroups As Integer, _
+                                               ByRef countAllLogs As Integer, ByRef countGroups As Integer, _
                                                ByRef countLogs As Integer, _
                                                ByRef countSchemes As Integer) As Boolean
         Dim success As Boolean = False

@@ -160,8 +160,8 @@ Public Class Params
         '-- aggiungo il param se non esiste
         If (paramEdited = False) And forceAddParam = True Then params.AppendFormat("{0}={1}{2}", skipParamName, skipParamValue, "::")
 
-        ' The result always carries the "\SkipList=" prefix, and every entry, the last one
-        ' included, ends with "::".
+        ' The result always carries the "\SkipList=" prefix, and its entries are joined by "::".
+        If params.ToString.EndsWith("::") Then params.Remove(params.Length - "::".Length, "::".Length)
         skipParams = params.ToString()
     End Sub
 #End Region
