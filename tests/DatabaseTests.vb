@@ -172,13 +172,13 @@ Public Class DatabaseTests
         End Try
     End Function
 
-    ''' <summary>Inserts a row of the field names and values given in turn.</summary>
+    ''' <summary>Inserts a row of the field names and values given in turn; throws when it cannot.</summary>
     Friend Shared Sub Save(table As String, guid As String, ParamArray values As Object())
         Dim fields As New ArrayList
         For i As Integer = 0 To values.Length - 1 Step 2
             fields.Add(New SQL2.FieldValue(values(i), values(i + 1)))
         Next
-        SQL2.SaveRow(table, fields, "GUID", guid, True)
+        If Not SQL2.SaveRow(table, fields, "GUID", guid, True) Then Throw New Exception("cannot insert into " & table)
     End Sub
 
     ''' <summary>"table:column type,...", one line per table that exists, with the columns in their order.</summary>

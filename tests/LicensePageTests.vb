@@ -16,9 +16,9 @@ Public Class LicensePageTests
     Private Const KeyBrandOther As String = "AAAA0000000000000004"  ' lptest_brand, brand 999
     Private Const KeyOtherScheme As String = "AAAA0000000000000005" ' lptest_other
 
-    Private Shared Function Run(name As String) As String
+    Friend Shared Function Run(name As String, Optional arg As String = Nothing) As String
         SiteHost.Site().Request("none.aspx")
-        Return SiteHost.Site().Run(TypeName, name)
+        Return SiteHost.Site().Run(TypeName, name, arg)
     End Function
 
     Private Shared Function Query(lic As String, sch As String, Optional extra As String = "") As String
@@ -82,7 +82,7 @@ Public Class LicensePageTests
             Dim key As String = AprKey(trial.Item2)
             Assert.Equal(20, key.Length)
             Assert.Contains("\License\IsTestKey=1", trial.Item2)
-            Assert.Equal(key & "|0", Run("PhoneKeys1"))
+            Assert.Equal(key & "|0", Run("PhoneKeys", "LPTEST-PC01-0001"))
 
             html = Page(q)
             Assert.Contains("id=""div_page_license_trial_not_expired""", html)
@@ -93,7 +93,7 @@ Public Class LicensePageTests
             Assert.Equal("", Run("ExpireTrials"))
             html = Page(q)
             Assert.Contains("id=""div_page_license_trial_expired""", html)
-            Assert.Contains("Your trial version expired 2 days", html)
+            Assert.Contains("Your trial version expired 1 day, 1 hour and 1 minute ago.", html)
             Assert.Equal("1", Value(html, "hid_disableSoftphoneApiStart"))
             Assert.True(Value(html, "hid_License").Length > 0)
         Finally
@@ -147,7 +147,7 @@ Public Class LicensePageTests
             Dim unreg = Handler("license_unregister_phone", q, "7107-LP1001", KeyRegistered)
             Assert.Equal(9201, unreg.Item1)
             Assert.Contains("\License\IsDemo=1", unreg.Item2)
-            Assert.Equal(KeyRegistered & "|1", Run("PhoneKeys2"))
+            Assert.Equal(KeyRegistered & "|1", Run("PhoneKeys", "LPTEST-PC02-0001"))
         Finally
             Run("Unlicensed")
         End Try
@@ -167,7 +167,7 @@ Public Class LicensePageTests
             Dim brand As String = Query("LPTEST-PC03-0001", "lptest_brand")
             Assert.Equal(2277, Handler("license_register_phone", brand, "LP1004", KeyBrandOther).Item1)
             Assert.Equal(9001, Handler("license_register_phone", brand, "LP1003", KeyBrandAlt).Item1)
-            Assert.Equal("", Run("PhoneKeys3"))
+            Assert.Equal(KeyBrandAlt & "|0", Run("PhoneKeys", "LPTEST-PC03-0001"))
         Finally
             Run("Unlicensed")
         End Try
@@ -188,7 +188,7 @@ Public Class LicensePageTests
             Assert.Equal(9201, demo.Item1)
             Assert.Contains("\License\IsDemo=1", demo.Item2)
             Assert.Contains("\License\Key=" & KeyRegistered, demo.Item2)
-            Assert.Equal(KeyRegistered & "|1", Run("PhoneKeys4"))
+            Assert.Equal(KeyRegistered & "|1", Run("PhoneKeys", "LPTEST-PC04-0001"))
         Finally
             Run("Unlicensed")
         End Try
@@ -196,7 +196,7 @@ Public Class LicensePageTests
 
     ''' <summary>
     ''' W24 and W25: a partner phone gets a new key, and the same key again on its next call; its status on the key
-    ''' is registered, another phone's not; an unknown or inactive key is refused by both.
+    ''' is registered, another phone's not, nor the phone once unregistered; an unknown or inactive key is refused by both.
     ''' </summary>
     <Fact>
     Public Sub PartnerRegistrationAndStatus()
@@ -207,10 +207,12 @@ Public Class LicensePageTests
             Assert.Equal(9001, first.Item1)
             Dim key As String = AprKey(first.Item2)
             Assert.Equal(key, AprKey(Handler("license_register_dalmetro", q).Item2))
-            Assert.Equal(key & "|0", Run("PhoneKeys5"))
+            Assert.Equal(key & "|0", Run("PhoneKeys", "LPTEST-PC05-0001"))
 
             Assert.Equal(9501, Handler("license_dalmetro_get_status", q & "&aid=" & key).Item1)
             Assert.Equal(5001, Handler("license_dalmetro_get_status", Query("LPTEST-PC06-0001", "lptest_plain", "&aid=" & key)).Item1)
+            Assert.Equal(9201, Handler("license_unregister_phone", q, "", key).Item1)
+            Assert.Equal(5001, Handler("license_dalmetro_get_status", q & "&aid=" & key).Item1)
             For Each name In {"license_dalmetro_get_status", "license_register_dalmetro"}
                 Assert.Equal(2279, Handler(name, q & "&aid=AAAA0000000000009999").Item1)
                 Assert.Equal(2279, Handler(name, Query("LPTEST-PC05-0001", "lptest_other", "&aid=" & key)).Item1)
@@ -267,38 +269,18 @@ Public Class LicensePageTests
     End Function
 
     Public Shared Function ExpireTrials() As String
-        Dim params As New Dictionary(Of String, Object) From {{"@validUntil", Now.AddDays(-2).AddMinutes(-5)}}
+        Dim params As New Dictionary(Of String, Object) From {{"@validUntil", Now.AddDays(-1).AddHours(-1).AddMinutes(-1).AddSeconds(-30)}}
         SQL2.ExecuteCommand("UPDATE ninja_keys_license_codes SET ValidUntil=@validUntil WHERE SchemeGUID LIKE 'lptest%' AND IsTestKey=1", params)
         Return ""
     End Function
 
     ''' <summary>"LicenseKey|PhoneStatus" of the phone's entries.</summary>
-    Private Shared Function PhoneKeys(phone As String) As String
+    Public Shared Function PhoneKeys(phone As String) As String
         Dim rows As New List(Of String)
         For Each r As DataRow In SQL2.GetDataTable("SELECT LicenseKey, PhoneStatus FROM ninja_keys_license_codes_phoneids WHERE PhoneId=@phone", New Dictionary(Of String, Object) From {{"@phone", phone}}).Rows
             rows.Add(r("LicenseKey") & "|" & r("PhoneStatus"))
         Next
         Return String.Join(";", rows)
-    End Function
-
-    Public Shared Function PhoneKeys1() As String
-        Return PhoneKeys("LPTEST-PC01-0001")
-    End Function
-
-    Public Shared Function PhoneKeys2() As String
-        Return PhoneKeys("LPTEST-PC02-0001")
-    End Function
-
-    Public Shared Function PhoneKeys3() As String
-        Return If(PhoneKeys("LPTEST-PC03-0001") = KeyBrandAlt & "|0", "", PhoneKeys("LPTEST-PC03-0001"))
-    End Function
-
-    Public Shared Function PhoneKeys4() As String
-        Return PhoneKeys("LPTEST-PC04-0001")
-    End Function
-
-    Public Shared Function PhoneKeys5() As String
-        Return PhoneKeys("LPTEST-PC05-0001")
     End Function
 
 End Class

@@ -70,7 +70,7 @@ Public Class RequestLicenseTests
             Assert.Equal("", Run("Keys"))
             Assert.Equal("212", ErrorCode("type=update_license&qty=5&aid=" & key))
         Finally
-            Run("Unlicensed")
+            LicensePageTests.Run("Unlicensed")
         End Try
     End Sub
 
@@ -94,7 +94,7 @@ Public Class RequestLicenseTests
             Assert.Equal("507", ErrorCode(RequestQuery("rltest_expired", "7107-1002", "INV-1002")))
             Assert.Equal("", Run("Keys"))
         Finally
-            Run("Unlicensed")
+            LicensePageTests.Run("Unlicensed")
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Public Class RequestLicenseTests
     <Fact>
     Public Sub LicenceGatesTheService()
         Try
-            Run("Unlicensed")
+            LicensePageTests.Run("Unlicensed")
             Assert.Equal("100", ErrorCode(RequestQuery("rltest_active", "7107-1003", "INV-1003")))
             Run("Restricted")
             Dim x As XElement = Answer(RequestQuery("rltest_active", "7107-1003", "INV-1003"))
@@ -117,22 +117,24 @@ Public Class RequestLicenseTests
             Run("NoLicence")
             Assert.Equal("1011", ErrorCode(RequestQuery("rltest_active", "7107-1003", "INV-1003")))
         Finally
-            Run("Unlicensed")
+            LicensePageTests.Run("Unlicensed")
         End Try
     End Sub
 
     ''' <summary>
     ''' W18 against a remote licence server: the page asks another instance's W12 (services.aspx?phone_licensing,
     ''' reached over HTTP through Licensing.RequestURL, which points at this machine) for the key, keeps the key in
-    ''' its own store, and has it updated and removed on both sides.
+    ''' its own store, and has it updated and removed on both sides. A licence server that answers an HTTP error, or
+    ''' none that answers at all, gives error 1500 and changes nothing.
     ''' </summary>
     <Fact>
     Public Sub RemoteRequestUpdateAndRemoveOfAKey()
         Assert.Equal("", Run("SetUpIntern"))
         Try
-            Assert.Equal("LicenseKeys:7107-2001|INV-2001|3|Jörg||3 LicenseKeys:7107-2001|INV-2001|5|Jörg||5 LicenseKeys: Errors:212", Run("RemoteRequests"))
+            Assert.Equal("LicenseKeys:7107-2001|INV-2001|3|Jörg||3 LicenseKeys:7107-2001|INV-2001|5|Jörg||5 Errors1500:7107-2001|INV-2001|5|Jörg||5 " &
+                         "LicenseKeys: Errors:212 Errors1500:", Run("RemoteRequests"))
         Finally
-            Run("Unlicensed")
+            LicensePageTests.Run("Unlicensed")
         End Try
     End Sub
 
@@ -185,11 +187,7 @@ Public Class RequestLicenseTests
     ''' </summary>
     Public Shared Function RemoteRequests() As String
         Dim ctx As HttpContext = HttpContext.Current, app = ctx.Application
-        Dim port As Integer
-        With New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            .Start() : port = CType(.LocalEndpoint, Net.IPEndPoint).Port : .Stop()
-        End With
-        Dim url As String = String.Format("http://127.0.0.1:{0}/", port)
+        Dim url As String = SiteHost.FreeUrl()
         SetLicence(True, "*", "rl_customer")
         Dim lic As HelpersAutoprov.XLicense.Lic = app("Application_License")
         lic.Licensing.UseInternRequest = False
@@ -197,51 +195,35 @@ Public Class RequestLicenseTests
         Dim server As New HelpersAutoprov.XLicense.Lic
         server.Licensing.Enabled = True
         server.Licensing.UseInternRequest = True
+        Dim failing As Boolean = False
 
-        Dim listener As New Net.HttpListener
-        listener.Prefixes.Add(url)
-        listener.Start()
-        Dim bridge As New Threading.Thread(
-            Sub()
-                HttpContext.Current = ctx
-                Try
-                    Do
-                        Dim c As Net.HttpListenerContext = listener.GetContext()
-                        Dim body As Byte() = InOut.StreamToByteArray(c.Request.InputStream, CInt(c.Request.ContentLength64))
-                        app("Application_License") = server
-                        Dim answer = New SiteHost().Request(c.Request.Url.AbsolutePath.Substring(1), c.Request.Url.Query.Substring(1), body, c.Request.ContentType)
-                        app("Application_License") = lic
-                        HttpContext.Current = ctx
-                        c.Response.OutputStream.Write(answer.Body, 0, answer.Body.Length)
-                        c.Response.Close()
-                    Loop
-                Catch ex As Exception
-                End Try
-            End Sub)
-        bridge.IsBackground = True
-        bridge.Start()
-        Try
-            Dim steps As New List(Of String)
-            Dim page = Function(query As String) As XElement
-                           Dim text As String = New SiteHost().Request("requestLicense.aspx", query).Text
-                           HttpContext.Current = ctx
-                           Return XDocument.Parse(text).Root.Elements().Single()
-                       End Function
+        Dim listener = SiteHost.Serve(url, Function(path, query, body)
+                                               If failing Then Return New SiteHost.Response With {.Status = 500, .Body = {}}
+                                               app("Application_License") = server
+                                               Dim answer = New SiteHost().Request(path, query, body, "application/octet-stream")
+                                               app("Application_License") = lic
+                                               Return answer
+                                           End Function)
+        Dim steps As New List(Of String)
+        Dim page = Function(query As String) As XElement
+                       Dim text As String = New SiteHost().Request("requestLicense.aspx", query).Text
+                       HttpContext.Current = ctx
+                       Return XDocument.Parse(text).Root.Elements().Single()
+                   End Function
+        Dim unreachable = Function(query As String) "Errors" & page(query).Element("ErrorCode").Value & ":" & Keys()
+        Using listener
             Dim x As XElement = page(RequestQuery("rltest_active", "7107-2001", "INV-2001"))
             Dim key As String = x.Element("LicenseKey").Value
             steps.Add(x.Name.LocalName & ":" & Keys())
             steps.Add(page("type=update_license&qty=5&aid=" & key).Name.LocalName & ":" & Keys())
+            failing = True
+            steps.Add(unreachable("type=update_license&qty=7&aid=" & key))
+            failing = False
             steps.Add(page("type=remove_license&aid=" & key).Name.LocalName & ":" & Keys())
             steps.Add("Errors:" & page("type=remove_license&aid=" & key).Element("ErrorCode").Value)
-            Return String.Join(" ", steps)
-        Finally
-            listener.Close()
-        End Try
-    End Function
-
-    Public Shared Function Unlicensed() As String
-        HttpContext.Current.Application("Application_License") = New HelpersAutoprov.XLicense.Lic()
-        Return ""
+        End Using
+        steps.Add(unreachable(RequestQuery("rltest_active", "7107-2002", "INV-2002")))
+        Return String.Join(" ", steps)
     End Function
 
     Public Shared Function Restricted() As String

@@ -263,11 +263,12 @@ Public Class ServicesTests
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         Assert.Equal("False", RunIn("ProfileCached", scheme))
-        Assert.True(HelpersAutoprov.Services.ReloadAutoprovAppicationData(HttpSite.Start(), HelpersAutoprov.Services.Service.reload_profiles))
+        Dim url As String = SiteHost.FreeUrl()
+        Using SiteHost.Serve(url, Function(page, query, body) SiteHost.Site().Request(page, query))
+            Assert.True(HelpersAutoprov.Services.ReloadAutoprovAppicationData(url, HelpersAutoprov.Services.Service.reload_profiles))
+        End Using
         Assert.Equal("True", RunIn("ProfileCached", scheme))
-        Dim closed As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        closed.Start() : Dim port As Integer = CType(closed.LocalEndpoint, IPEndPoint).Port : closed.Stop()
-        Assert.False(HelpersAutoprov.Services.ReloadAutoprovAppicationData(String.Format("http://127.0.0.1:{0}/", port), HelpersAutoprov.Services.Service.reload_profiles))
+        Assert.False(HelpersAutoprov.Services.ReloadAutoprovAppicationData(SiteHost.FreeUrl(), HelpersAutoprov.Services.Service.reload_profiles))
     End Sub
 
 #End Region
@@ -301,14 +302,6 @@ Public Class ServicesTests
         Return ""
     End Function
 
-    Private Shared Sub Insert(table As String, ParamArray nameValues() As Object)
-        Dim fields As New List(Of SQL2.FieldValue)
-        For i As Integer = 0 To nameValues.Length - 1 Step 2
-            fields.Add(New SQL2.FieldValue(nameValues(i), nameValues(i + 1)))
-        Next
-        If Not SQL2.SaveRow(table, fields, "GUID", Nothing, True) Then Throw New Exception("cannot insert into " & table)
-    End Sub
-
     Private Shared Function Query(sql As String) As DataTable
         Return SQL2.GetDataTable(sql, Nothing)
     End Function
@@ -322,19 +315,19 @@ Public Class ServicesTests
     ''' <summary>"GUID;phoneId;salt": an active brand scheme (brand 7) with, when a salt is given, its NinjaWizard_GUI params holding it.</summary>
     Public Shared Function AddScheme() As String
         Dim a() As String = Arg().Split(";"c)
-        Insert("ninja_schemes", "GUID", a(0), "Description", "svc test", "active", 1, "isBrand", 1, "phoneId", a(1), "brandId", 7, "validUntil", New Date(1899, 12, 31), "Deleted", 0)
-        If a(2) > "" Then Insert("ninja_params", "GUID", Guid.NewGuid.ToString("N"), "SchemeGUID", a(0), "active", 1, "paramsType", 9, "messageType", 0, "params", "\WebApp\ParamSalt=" & a(2), "Deleted", 0)
+        DatabaseTests.Save("ninja_schemes", a(0), "Description", "svc test", "active", 1, "isBrand", 1, "phoneId", a(1), "brandId", 7, "validUntil", New Date(1899, 12, 31), "Deleted", 0)
+        If a(2) > "" Then DatabaseTests.Save("ninja_params", Guid.NewGuid.ToString("N"), "SchemeGUID", a(0), "active", 1, "paramsType", 9, "messageType", 0, "params", "\WebApp\ParamSalt=" & a(2), "Deleted", 0)
         Return ""
     End Function
 
     Public Shared Function AddGroup() As String
         Dim a() As String = Arg().Split(";"c)
-        Insert("ninja_groups", "GUID", a(1), "SchemeGUID", a(0), "active", 1, "Deleted", 0)
+        DatabaseTests.Save("ninja_groups", a(1), "SchemeGUID", a(0), "active", 1, "Deleted", 0)
         Return ""
     End Function
 
     Public Shared Function AddAccount() As String
-        Insert("ninja_accounts", "GUID", Arg(), "SchemeGUID", "", "GroupGUID", "", "active", 1, "description", "dump test", "Deleted", 0)
+        DatabaseTests.Save("ninja_accounts", Arg(), "SchemeGUID", "", "GroupGUID", "", "active", 1, "description", "dump test", "Deleted", 0)
         Return ""
     End Function
 
@@ -345,18 +338,18 @@ Public Class ServicesTests
 
     Public Shared Function AddFile() As String
         Dim a() As String = Arg().Split(";"c)
-        Insert("ninja_files", "GUID", Guid.NewGuid.ToString("N"), "SchemeGUID", a(0), "FileName", a(1), "FileBytes", Text.Encoding.UTF8.GetBytes(a(2)))
+        DatabaseTests.Save("ninja_files", Guid.NewGuid.ToString("N"), "SchemeGUID", a(0), "FileName", a(1), "FileBytes", Text.Encoding.UTF8.GetBytes(a(2)))
         Return ""
     End Function
 
     ''' <summary>An active key with two registered phones, KEY-P1 and KEY-P2.</summary>
     Public Shared Function AddLicenseKey() As String
         Dim key As String = Arg()
-        Insert("ninja_keys_license_codes", "GUID", Guid.NewGuid.ToString("N"), "CustomerNumber", "C1", "InvoiceNumber", "I1", "SchemeGUID", "", "BrandID", 7,
+        DatabaseTests.Save("ninja_keys_license_codes", Guid.NewGuid.ToString("N"), "CustomerNumber", "C1", "InvoiceNumber", "I1", "SchemeGUID", "", "BrandID", 7,
                "RequestedOn", Now, "LicenseKey", key, "LicenseCounter", 5, "Factor", 1, "IsActive", 1, "IsTestKey", 0, "LicenseDate", Now, "ValidUntil", New Date(1899, 12, 31),
                "CreatedDate", Now, "ChangedDate", Now)
         For Each p As String In {"-P1", "-P2"}
-            Insert("ninja_keys_license_codes_phoneids", "GUID", Guid.NewGuid.ToString("N"), "LicenseKey", key, "PhoneId", key & p, "PhoneStatus", 0, "CreatedDate", Now)
+            DatabaseTests.Save("ninja_keys_license_codes_phoneids", Guid.NewGuid.ToString("N"), "LicenseKey", key, "PhoneId", key & p, "PhoneStatus", 0, "CreatedDate", Now)
         Next
         Return ""
     End Function
@@ -427,40 +420,6 @@ Public Class ServicesTests
         Dim answer = New SiteHost().Request("services.aspx", "phone_licensing_x&sessionid=X1", Data.SerializeDataset(ds, True, "X1"), "application/octet-stream")
         Return HelpersAutoprov.HelpersNinjaTools.DecryptString(answer.Text, "X1")
     End Function
-
-#End Region
-
-#Region "Hosting"
-
-    ''' <summary>The site answering real HTTP GETs on 127.0.0.1, through an HttpListener of the test process.</summary>
-    Private Class HttpSite
-        Private Shared _url As String, _listener As HttpListener
-
-        ''' <summary>The site's URL.</summary>
-        Public Shared Function Start() As String
-            If _url Is Nothing Then
-                Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-                probe.Start() : _url = String.Format("http://127.0.0.1:{0}/", CType(probe.LocalEndpoint, IPEndPoint).Port) : probe.Stop()
-                _listener = New HttpListener
-                _listener.Prefixes.Add(_url)
-                _listener.Start()
-                Dim t As New Threading.Thread(AddressOf Listen) With {.IsBackground = True}
-                t.Start()
-            End If
-            Return _url
-        End Function
-
-        Private Shared Sub Listen()
-            Do
-                Dim ctx As HttpListenerContext = _listener.GetContext()
-                Dim r = SiteHost.Site().Request(ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c))
-                ctx.Response.StatusCode = r.Status
-                ctx.Response.ContentLength64 = r.Body.Length
-                ctx.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
-                ctx.Response.Close()
-            Loop
-        End Sub
-    End Class
 
 #End Region
 

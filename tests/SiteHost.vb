@@ -38,17 +38,16 @@ Public Class SiteHost
             Next
             Directory.CreateDirectory(Path.Combine(RunFolder, "C:\NinjaAutoprovAppData\"))
             Environment.CurrentDirectory = RunFolder
-            File.WriteAllText("C:\NinjaAutoprovAppData\config.ini", ConfigIni(If(Environment.GetEnvironmentVariable("TEST_DB_TYPE"), "MySQL")))
+            File.WriteAllText("C:\NinjaAutoprovAppData\config.ini", ConfigIni())
             _site = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", siteFolder), SiteHost)
         End If
         Return _site
     End Function
 
-    ''' <summary>config.ini for the test database: MySQL on the local MariaDB, or a SQLite file in the run folder.</summary>
-    Public Shared Function ConfigIni(dbType As String) As String
-        Dim conn As String = If(dbType = "SQLite", "Data Source=" & Path.Combine(RunFolder, "autoprov_test.sqlite"),
-                                If(Environment.GetEnvironmentVariable("TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=autoprov_test;Uid=autoprov;Pwd=autoprov"))
-        Return String.Format(File.ReadAllText(Path.Combine(OutFolder, "..", "..", "config.ini.template")), dbType, Security.SecurityElement.Escape(conn))
+    ''' <summary>config.ini for the test database, MySQL on the local MariaDB.</summary>
+    Private Shared Function ConfigIni() As String
+        Dim conn As String = "Server=127.0.0.1;Port=3306;Database=autoprov_test;Uid=autoprov;Pwd=autoprov"
+        Return String.Format(File.ReadAllText(Path.Combine(OutFolder, "..", "..", "config.ini.template")), "MySQL", Security.SecurityElement.Escape(conn))
     End Function
 
     Private Shared Sub CopyFolder(source As String, target As String)
@@ -76,19 +75,58 @@ Public Class SiteHost
         Return New Response With {.Status = wr.Status, .StatusText = wr.StatusText, .Body = wr.Output.ToArray(), .Headers = wr.Headers.ToString()}
     End Function
 
-    ''' <summary>Runs a Shared Function of the tests (no arguments, returns a String) inside the hosted
-    ''' domain with an HttpContext of the application, as code running in a request would.</summary>
-    Public Function Run(typeName As String, methodName As String) As String
+    ''' <summary>Runs a Shared Function of the tests (no arguments, or the one String given; returns a String)
+    ''' inside the hosted domain with an HttpContext of the application, as code running in a request would.</summary>
+    Public Function Run(typeName As String, methodName As String, Optional arg As String = Nothing) As String
         Dim wr As New TestWorkerRequest("default.aspx", "", Nothing, Nothing, "127.0.0.1")
         Dim previous As System.Web.HttpContext = System.Web.HttpContext.Current
         System.Web.HttpContext.Current = New System.Web.HttpContext(wr)
         Try
-            Return CStr(Type.GetType(typeName, True).GetMethod(methodName).Invoke(Nothing, Nothing))
+            Return CStr(Type.GetType(typeName, True).GetMethod(methodName).Invoke(Nothing, If(arg Is Nothing, Nothing, {arg})))
         Catch ex As Reflection.TargetInvocationException
             Return "EXCEPTION: " & ex.InnerException.ToString()
         Finally
             System.Web.HttpContext.Current = previous
         End Try
+    End Function
+
+    ''' <summary>A URL of 127.0.0.1 at a port that nothing listens on.</summary>
+    Public Shared Function FreeUrl() As String
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Return String.Format("http://127.0.0.1:{0}/", port)
+    End Function
+
+    ''' <summary>
+    ''' Another instance answering real HTTP at url: each request's page, query and body (Nothing for a GET) go to
+    ''' answer, on a thread with the caller's HttpContext, and its status and body go back; until the listener is closed.
+    ''' </summary>
+    Public Shared Function Serve(url As String, answer As Func(Of String, String, Byte(), Response)) As Net.HttpListener
+        Dim listener As New Net.HttpListener
+        listener.Prefixes.Add(url)
+        listener.Start()
+        Dim ctx As System.Web.HttpContext = System.Web.HttpContext.Current
+        Dim bridge As New Threading.Thread(
+            Sub()
+                Try
+                    Do
+                        Dim c As Net.HttpListenerContext = listener.GetContext()
+                        System.Web.HttpContext.Current = ctx
+                        Dim body As Byte() = If(c.Request.HasEntityBody, HelpersObnorelPublic.InOut.StreamToByteArray(c.Request.InputStream, CInt(c.Request.ContentLength64)), Nothing)
+                        Dim r As Response = answer(c.Request.Url.AbsolutePath.Substring(1), c.Request.Url.Query.TrimStart("?"c), body)
+                        c.Response.StatusCode = r.Status
+                        c.Response.ContentLength64 = r.Body.Length
+                        c.Response.OutputStream.Write(r.Body, 0, r.Body.Length)
+                        c.Response.Close()
+                    Loop
+                Catch ex As Exception
+                    ' The listener closed.
+                End Try
+            End Sub) With {.IsBackground = True}
+        bridge.Start()
+        Return listener
     End Function
 
     <Serializable>

@@ -38,14 +38,10 @@ Public Class SyncTests
     End Function
 
     Public Shared Function SyncOverHttp() As String
-        Dim ctx As HttpContext = HttpContext.Current, app = ctx.Application
+        Dim app = HttpContext.Current.Application
         Dim b As String = HelpersObnorelPublic.Common.NewGUID(28), newer As New Date(2037, 1, 1), older As New Date(2036, 6, 1)
         Dim fallback As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Fallback, .serverGUID = "L8-F", .saltKey = Salt}
-        Dim port As Integer
-        With New Sockets.TcpListener(IPAddress.Loopback, 0)
-            .Start() : port = CType(.LocalEndpoint, IPEndPoint).Port : .Stop()
-        End With
-        Dim url As String = String.Format("http://127.0.0.1:{0}/", port)
+        Dim url As String = SiteHost.FreeUrl()
         fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "L8-P", .AutoprovURL = url})
         fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "L8-Q", .AutoprovURL = url})
         fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = False, .ServerGUID = "L8-R", .AutoprovURL = url})
@@ -53,8 +49,7 @@ Public Class SyncTests
         Dim config = AutoprovLibs.v2.Config.GetConfig(True)
         Dim phoneSync = config.ServerSyncs.Find(Function(x) x.Type = AutoprovLibs.v2.Structures.Config.SyncType.PhoneLicenses)
         Dim stamp As Date = phoneSync.TimeStamp
-        Dim listener As New HttpListener, served As Integer = 0
-        listener.Prefixes.Add(url)
+        Dim listener As HttpListener = Nothing, served As Integer = 0
         Try
             Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Primary, True, False)
             ' The primary's rows: one of each kind changed after the fallback's time stamp, one code before it, and the
@@ -70,29 +65,14 @@ Public Class SyncTests
 
             ' The bridge: each POST goes to the site's services.aspx?sync_lic under the primary's licence; once the page
             ' has answered the first one (to L8-P), the code it sent is taken out, as they live on the primary, so the fallback must write them back.
-            listener.Start()
-            Dim bridge As New Threading.Thread(
-                Sub()
-                    Try
-                        Do
-                            Dim c As HttpListenerContext = listener.GetContext()
-                            Dim body As Byte() = InOut.StreamToByteArray(c.Request.InputStream, CInt(c.Request.ContentLength64))
-                            app("Application_License") = PrimaryLic()
-                            Dim answer = New SiteHost().Request("services.aspx", "sync_lic", body, "application/octet-stream")
-                            app("Application_License") = fallback
-                            HttpContext.Current = ctx
-                            served += 1
-                            If served = 1 Then SQL2.ExecuteCommand("DELETE FROM ninja_keys_license_codes WHERE GUID=@g", New Dictionary(Of String, Object) From {{"@g", b & "c-new"}})
-                            c.Response.ContentLength64 = answer.Body.Length
-                            c.Response.OutputStream.Write(answer.Body, 0, answer.Body.Length)
-                            c.Response.Close()
-                        Loop
-                    Catch ex As Exception
-                        ' The listener closed.
-                    End Try
-                End Sub)
-            bridge.IsBackground = True
-            bridge.Start()
+            listener = SiteHost.Serve(url, Function(page, query, body)
+                                               app("Application_License") = PrimaryLic()
+                                               Dim answer = New SiteHost().Request(page, query, body, "application/octet-stream")
+                                               app("Application_License") = fallback
+                                               served += 1
+                                               If served = 1 Then SQL2.ExecuteCommand("DELETE FROM ninja_keys_license_codes WHERE GUID=@g", New Dictionary(Of String, Object) From {{"@g", b & "c-new"}})
+                                               Return answer
+                                           End Function)
 
             app("Application_License") = fallback
             Dim results As List(Of SyncResult) = dbSync.PhoneLicensing.SyncLicenses()
@@ -106,7 +86,7 @@ Public Class SyncTests
             lines.Add(String.Join(",", SQL2.SELECT_FROM_TABLE("ninja_keys_license_codes_phoneids", String.Format("GUID LIKE '{0}%'", b), "").Rows.Cast(Of DataRow).Select(Function(r) r("PhoneId"))))
             Return String.Join("|", lines)
         Finally
-            listener.Close()
+            If listener IsNot Nothing Then listener.Close()
             For Each t In {"ninja_keys_license_codes", "ninja_keys_license_codes_params", "ninja_keys_license_codes_phoneids", "ninja_keys_license_codes_phoneids_deletes"}
                 SQL2.ExecuteCommand(String.Format("DELETE FROM {0} WHERE GUID LIKE @b", t), New Dictionary(Of String, Object) From {{"@b", b & "%"}})
             Next

@@ -21,12 +21,10 @@ Public Class HelpersLicensing_2015
     Public Shared Sub GenarateDemoAPR(appPath As String, customerNumber As String, licenseKey As String, brandID As Integer, schemeGUID As String, autoprovURL As String,
                                       schemeParams As List(Of PhoneParams.AprParam), ByRef apr As Byte(), ByRef err As String)
         Dim aprParams As New List(Of PhoneParams.AprParam)(schemeParams)
-        PhoneParams.SetAprParamValue(aprParams, "\License\IsDemo", "1")
+        Software.SetBaseParams(aprParams, True, schemeGUID, autoprovURL)
         PhoneParams.SetAprParamValue(aprParams, "\License\CustomerNumber", customerNumber)
         PhoneParams.SetAprParamValue(aprParams, "\License\Key", licenseKey)
         PhoneParams.SetAprParamValue(aprParams, "\License\BrandID", brandID)
-        PhoneParams.SetAprParamValue(aprParams, "\License\SchemeGUID", schemeGUID)
-        PhoneParams.SetAprParamValue(aprParams, "\License\AutoprovURL", autoprovURL)
         BuildAPR(appPath, aprParams, apr, err)
     End Sub
 
@@ -70,20 +68,17 @@ Public Class HelpersLicensing_2015
     End Class
 
     Public Class DoAction
-        Private Shared ReadOnly tableLicenseCodes As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
-        Private Shared ReadOnly tablePhoneIDs As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
-
         Public Function HasBrandLicense(schemeGUID As String, licID As String, licIDLeft As String) As Boolean
             Return Queries.Licensing.HasBrandLicense(schemeGUID, licID, licIDLeft)
         End Function
 
         ''' <summary>
-        ''' A new key of 20 hex characters, as the shop's keys (FormatCode shows it in the 24
-        ''' characters of the page's key box); the arguments do not change it. Only the key is
-        ''' made; the caller saves it.
+        ''' A new key as the shop makes it: the key of a test request, which saves nothing
+        ''' (FormatCode shows it in the 24 characters of the page's key box); the arguments do not
+        ''' change it. The caller saves it.
         ''' </summary>
         Public Function GenerateLicenseKey(isBrand As Boolean, requestedOn As Date, isTrial As Boolean) As String
-            Return Guid.NewGuid.ToString("N").Substring(0, 20).ToUpper
+            Return Queries2.ShopLicenses.RequestLicense(False, "", "", "", 0, "", "", 0, 1, "", "", "", False, False, True)
         End Function
 
         ''' <summary>
@@ -123,22 +118,7 @@ Public Class HelpersLicensing_2015
         ''' then takes the full LICID) is updated, or a new one is added.
         ''' </summary>
         Public Sub RegisterPhone(licenseKey As String, licID As String, licIDLeft As String)
-            Dim sql As String = String.Format("UPDATE {0} SET PhoneId=@licID, PhoneStatus=@phoneStatus, RoboTimeStamp=@now WHERE LicenseKey=@licenseKey AND (PhoneId=@licID OR PhoneId=@licIDLeft)", tablePhoneIDs)
-            Dim params As New Dictionary(Of String, Object) From {
-                {"@licID", licID},
-                {"@phoneStatus", CInt(Enums.PhoneStatus.Registered)},
-                {"@now", Now},
-                {"@licenseKey", licenseKey},
-                {"@licIDLeft", If(licIDLeft, "")}}
-            If HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params) = 0 Then
-                Dim fieldValues As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LicenseKey", licenseKey))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneId", licID))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneStatus", CInt(Enums.PhoneStatus.Registered)))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("CreatedDate", Now))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", Now))
-                HelpersObnorelPublic.SQL2.SaveRow(tablePhoneIDs, fieldValues, "GUID", HelpersObnorelPublic.Common.NewGUID(32), True)
-            End If
+            Queries2.NinjaLicensing.SetPhoneStatusForceAdd(licenseKey, licID, licIDLeft, Enums.PhoneStatus.Registered)
         End Sub
 
         ''' <summary>
@@ -162,14 +142,7 @@ Public Class HelpersLicensing_2015
         ''' The newest key of the scheme, not a trial key, that lists the phone; "" when none does.
         ''' </summary>
         Public Function GetExistingLicenseKey(schemeGUID As String, licID As String, licIDLeft As String) As String
-            Dim sql As String = String.Format("SELECT K.LicenseKey FROM {0} AS K, {1} AS P WHERE K.LicenseKey=P.LicenseKey AND K.SchemeGUID=@schemeGUID AND K.IsTestKey=0 AND (P.PhoneId=@licID OR P.PhoneId=@licIDLeft) ORDER BY K.LicenseDate DESC", tableLicenseCodes, tablePhoneIDs)
-            Dim params As New Dictionary(Of String, Object) From {
-                {"@schemeGUID", schemeGUID},
-                {"@licID", licID},
-                {"@licIDLeft", If(licIDLeft, "")}}
-            Dim dt As DataTable = HelpersObnorelPublic.SQL2.GetDataTable(sql, params)
-            If dt.Rows.Count = 0 Then Return ""
-            Return dt.Rows(0)("LicenseKey")
+            Return Queries.Licensing.GetPhoneLicenseKey(schemeGUID, licID, licIDLeft, False)
         End Function
     End Class
 

@@ -342,11 +342,7 @@ Partial Public Class Queries
                 fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", licenseCode.RoboTimeStamp))
                 ' Failures are reported through cntErrors and the loop goes on, so one bad row
                 ' does not stop the rest.
-                If HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodes, fieldValues, "GUID", licenseCode.GUID, False) Then
-                    cntUpdates += 1
-                Else
-                    cntErrors += 1
-                End If
+                SaveCounted(dbTables.LicenseCodes, fieldValues, licenseCode.GUID, cntErrors, cntUpdates)
             Next
 
             Return True
@@ -364,11 +360,7 @@ Partial Public Class Queries
                 fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("Params", licenseCodeParam.Params))
                 fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("CreatedDate", licenseCodeParam.CreatedDate))
                 fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", licenseCodeParam.RoboTimeStamp))
-                If HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodesParams, fieldValues, "GUID", licenseCodeParam.GUID, False) Then
-                    cntUpdates += 1
-                Else
-                    cntErrors += 1
-                End If
+                SaveCounted(dbTables.LicenseCodesParams, fieldValues, licenseCodeParam.GUID, cntErrors, cntUpdates)
             Next
 
             Return True

@@ -33,7 +33,11 @@ Partial Public Class Queries
             HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params)
         End Sub
 
-        Private Shared Function GetPhoneLicenseKey(schemeGUID As String, licID As String, licID_Left As String, isTestKey As Boolean) As String
+        ''' <summary>
+        ''' The newest key of the scheme, a trial key or not as isTestKey says, that lists the
+        ''' phone; "" when none does.
+        ''' </summary>
+        Public Shared Function GetPhoneLicenseKey(schemeGUID As String, licID As String, licID_Left As String, isTestKey As Boolean) As String
             Dim sql As New Text.StringBuilder
             sql.AppendFormat("SELECT K.LicenseKey FROM {0} AS K, {1} AS P", dbTables.LicenseCodes, dbTables.LicenseCodesPhoneIDs)
             sql.Append(" WHERE K.LicenseKey=P.LicenseKey AND K.SchemeGUID=@schemeGUID AND K.IsTestKey=@isTestKey")

@@ -6,23 +6,7 @@ Partial Public Class Queries
         ''' </summary>
         Public Shared Function SaveLicenseCodesPhoneIDs(licenseCodePhoneIDs As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids), ByRef cntErrors As Integer, ByRef cntInserts As Integer, ByRef cntUpdates As Integer) As Boolean
             For Each phoneID As AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids In licenseCodePhoneIDs
-                Dim fieldValues As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LicenseKey", phoneID.LicenseKey))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneId", phoneID.PhoneId))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("MD5", phoneID.MD5))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneStatus", phoneID.PhoneStatus))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("SoftwareVersion", phoneID.SoftwareVersion))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LocalIP", phoneID.LocalIP))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("WinUser", phoneID.WinUser))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LastVersionUpdate", phoneID.LastVersionUpdate))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("CreatedDate", phoneID.CreatedDate))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", phoneID.RoboTimeStamp))
-                If HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodesPhoneIDs, fieldValues, "GUID", phoneID.GUID, False) Then
-                    cntUpdates += 1
-                Else
-                    cntErrors += 1
-                End If
+                SaveCounted(dbTables.LicenseCodesPhoneIDs, FieldValuesOf(phoneID), phoneID.GUID, cntErrors, cntUpdates)
             Next
 
             Return True
@@ -43,16 +27,28 @@ Partial Public Class Queries
                     Continue For
                 End Try
 
-                Dim fieldValues As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneIdGUID", phoneIDDelete.PhoneIdGUID))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LicenseKey", phoneIDDelete.LicenseKey))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneId", phoneIDDelete.PhoneId))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("DeletedDate", phoneIDDelete.DeletedDate))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", phoneIDDelete.RoboTimeStamp))
-                If Not HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodesPhoneIDsDeletes, fieldValues, "GUID", phoneIDDelete.GUID, False) Then cntErrors += 1
+                If Not HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodesPhoneIDsDeletes, FieldValuesOf(phoneIDDelete), "GUID", phoneIDDelete.GUID, False) Then cntErrors += 1
             Next
 
             Return True
+        End Function
+
+        ''' <summary>
+        ''' Saves the row by its GUID, counted in cntUpdates, or in cntErrors when it fails.
+        ''' </summary>
+        Private Shared Sub SaveCounted(table As String, fieldValues As List(Of HelpersObnorelPublic.SQL2.FieldValue), guid As String, ByRef cntErrors As Integer, ByRef cntUpdates As Integer)
+            If HelpersObnorelPublic.SQL2.SaveRow(table, fieldValues, "GUID", guid, False) Then
+                cntUpdates += 1
+            Else
+                cntErrors += 1
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Every property of a synced row but its GUID (the key), each under the column of its name.
+        ''' </summary>
+        Private Shared Function FieldValuesOf(row As Object) As List(Of HelpersObnorelPublic.SQL2.FieldValue)
+            Return row.GetType().GetProperties().Where(Function(p) p.Name <> "GUID").Select(Function(p) New HelpersObnorelPublic.SQL2.FieldValue(p.Name, p.GetValue(row, Nothing))).ToList()
         End Function
 
     End Class

@@ -108,21 +108,25 @@ Partial Public Class Queries2
         ''' Every phone of the key becomes Unregistered. False when the key has no phones.
         ''' </summary>
         Public Shared Function UnregisterPhones(licenseKey As String) As Boolean
-            Return SetPhoneUnregistered(licenseKey, "", False)
+            Return SetPhoneStatus(licenseKey, "", False, HelpersAutoprov.Enums.PhoneStatus.Unregistered)
         End Function
 
         ''' <summary>
         ''' The phone is looked up by phoneId first, then by phoneIdLeft (its LICID_Left).
         ''' </summary>
         Public Shared Function UnregisterPhone(licenseKey As String, phoneId As String, phoneIdLeft As String) As Boolean
-            If SetPhoneUnregistered(licenseKey, phoneId, True) Then Return True
-            Return phoneIdLeft > "" AndAlso SetPhoneUnregistered(licenseKey, phoneIdLeft, True)
+            If SetPhoneStatus(licenseKey, phoneId, True, HelpersAutoprov.Enums.PhoneStatus.Unregistered) Then Return True
+            Return phoneIdLeft > "" AndAlso SetPhoneStatus(licenseKey, phoneIdLeft, True, HelpersAutoprov.Enums.PhoneStatus.Unregistered)
         End Function
 
-        Private Shared Function SetPhoneUnregistered(licenseKey As String, phoneId As String, onePhone As Boolean) As Boolean
+        ''' <summary>
+        ''' The status of the key's phone phoneId, or of every phone of the key when not onePhone.
+        ''' False when no phone was changed.
+        ''' </summary>
+        Public Shared Function SetPhoneStatus(licenseKey As String, phoneId As String, onePhone As Boolean, phoneStatus As HelpersAutoprov.Enums.PhoneStatus) As Boolean
             Dim sql As String = String.Format("UPDATE {0} SET PhoneStatus=@phoneStatus, RoboTimeStamp=@now WHERE LicenseKey=@licenseKey", dbTables.LicenseCodesPhoneIDs)
             Dim params As New Dictionary(Of String, Object) From {
-                {"@phoneStatus", CInt(HelpersAutoprov.Enums.PhoneStatus.Unregistered)},
+                {"@phoneStatus", CInt(phoneStatus)},
                 {"@now", Now},
                 {"@licenseKey", licenseKey}}
             If onePhone Then
@@ -131,6 +135,29 @@ Partial Public Class Queries2
             End If
             Return HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params) > 0
         End Function
+
+        ''' <summary>
+        ''' The key's entry for the phone (by phoneId, or by phoneIdLeft, which then takes phoneId)
+        ''' gets the status; a phone the key does not list is added with it.
+        ''' </summary>
+        Public Shared Sub SetPhoneStatusForceAdd(licenseKey As String, phoneId As String, phoneIdLeft As String, phoneStatus As HelpersAutoprov.Enums.PhoneStatus)
+            Dim sql As String = String.Format("UPDATE {0} SET PhoneId=@phoneId, PhoneStatus=@phoneStatus, RoboTimeStamp=@now WHERE LicenseKey=@licenseKey AND (PhoneId=@phoneId OR PhoneId=@phoneIdLeft)", dbTables.LicenseCodesPhoneIDs)
+            Dim params As New Dictionary(Of String, Object) From {
+                {"@phoneId", phoneId},
+                {"@phoneStatus", CInt(phoneStatus)},
+                {"@now", Now},
+                {"@licenseKey", licenseKey},
+                {"@phoneIdLeft", If(phoneIdLeft, "")}}
+            If HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params) = 0 Then
+                Dim fieldValues As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
+                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LicenseKey", licenseKey))
+                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneId", phoneId))
+                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneStatus", CInt(phoneStatus)))
+                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("CreatedDate", Now))
+                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", Now))
+                HelpersObnorelPublic.SQL2.SaveRow(dbTables.LicenseCodesPhoneIDs, fieldValues, "GUID", HelpersObnorelPublic.Common.NewGUID(32), True)
+            End If
+        End Sub
 
         ''' <summary>
         ''' One row of ninja_keys_license_codes_logs; ReasonString is the name of the reason.
@@ -160,9 +187,11 @@ Partial Public Class Queries2
             Return output
         End Function
 
+        ''' <summary>
+        ''' A phone of a key, as GetJugglerKey lists them.
+        ''' </summary>
         Public Class LicensePhone
-            Public PhoneID As String = ""
-            Public PhoneStatus As HelpersAutoprov.Enums.PhoneStatus
+            Inherits AutoprovLibs.v1.KeysLicense.Autoprovisioning.JugglerKey.JugglerKeyPhoneID
         End Class
 
     End Class
@@ -246,7 +275,7 @@ Partial Public Class Queries2
 
         ''' <summary>
         ''' The first active params row of the scheme with this paramsType and messageType, or
-        ''' Nothing. An lcid of "" matches every lcid.
+        ''' Nothing. lcid is not read: every caller passes "", which matches every lcid.
         ''' </summary>
         Public Shared Function getParams(schemeGUID As String, lcid As String, paramsType As AutoprovConsts.ParamsTypes, messageType As AutoprovConsts.MessageTypes) As DataRow
             Dim sql As String = String.Format("SELECT * FROM {0} WHERE SchemeGUID=@schemeGUID AND active=1 AND Deleted=0 AND paramsType=@paramsType AND messageType=@messageType", dbTables.Params)
@@ -254,10 +283,6 @@ Partial Public Class Queries2
                 {"@schemeGUID", schemeGUID},
                 {"@paramsType", CInt(paramsType)},
                 {"@messageType", CInt(messageType)}}
-            If lcid > "" Then
-                sql &= " AND lcid=@lcid"
-                params.Add("@lcid", lcid)
-            End If
             Dim dt As DataTable = HelpersObnorelPublic.SQL2.GetDataTable(sql, params)
             If dt.Rows.Count > 0 Then Return dt.Rows(0)
             Return Nothing

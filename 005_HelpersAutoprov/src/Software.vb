@@ -8,7 +8,7 @@ Public Class Software
     ''' </summary>
     Public Shared Function GenerateAPR(ByRef infoError As String, templateVersion As Integer, isDemo As Boolean, schemeGUID As String, aprParams As List(Of PhoneParams.AprParam), license As XLicense.Lic) As Byte()
         Dim allParams As New List(Of PhoneParams.AprParam)(aprParams)
-        SetBaseParams(allParams, isDemo, schemeGUID, license)
+        SetBaseParams(allParams, isDemo, schemeGUID, license.autoprovURL)
 
         Return WriteAPR(infoError, allParams)
     End Function
@@ -18,7 +18,7 @@ Public Class Software
     ''' </summary>
     Public Shared Function GenerateAPR(ByRef infoError As String, templateVersion As Integer, isDemo As Boolean, schemeGUID As String, brandID As Integer, license As XLicense.Lic, fetchUrlSequence As Integer, checkExeName As String, licenseValidation As Boolean, paramSalt As String, skipSIPUserDatainFetchURL As Boolean, skipSIPUserPWDinFetchURL As Boolean, configureAcsProv As Boolean, acsUsername As String, acsPassword As String, isFromRequestURL As Boolean, moreParams As String) As Byte()
         Dim allParams As New List(Of PhoneParams.AprParam)
-        SetBaseParams(allParams, isDemo, schemeGUID, license)
+        SetBaseParams(allParams, isDemo, schemeGUID, license.autoprovURL)
         PhoneParams.SetAprParamValue(allParams, "\Brand\BrandID", brandID)
         PhoneParams.SetAprParamValue(allParams, "\Brand\CheckExeName", checkExeName)
         PhoneParams.SetAprParamValue(allParams, "\CompilerValue\FetchURLSequence", fetchUrlSequence)
@@ -40,11 +40,11 @@ Public Class Software
 
     ''' <summary>
     ''' What the phone needs to poll: its scheme (the "sch" of the poll), the server and whether it
-    ''' runs as demo (the poll's "isdemo"), named as in the licence page's APR.
+    ''' runs as demo (the poll's "isdemo"); the licence page's demo APR starts with them too.
     ''' </summary>
-    Private Shared Sub SetBaseParams(ByRef aprParams As List(Of PhoneParams.AprParam), isDemo As Boolean, schemeGUID As String, license As XLicense.Lic)
+    Public Shared Sub SetBaseParams(ByRef aprParams As List(Of PhoneParams.AprParam), isDemo As Boolean, schemeGUID As String, autoprovURL As String)
         PhoneParams.SetAprParamValue(aprParams, "\License\SchemeGUID", schemeGUID)
-        PhoneParams.SetAprParamValue(aprParams, "\License\AutoprovURL", license.autoprovURL)
+        PhoneParams.SetAprParamValue(aprParams, "\License\AutoprovURL", autoprovURL)
         PhoneParams.SetAprParamValue(aprParams, "\License\IsDemo", IIf(isDemo, "1", "0"))
     End Sub
 

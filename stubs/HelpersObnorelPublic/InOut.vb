@@ -24,9 +24,9 @@ Public NotInheritable Class InOut
         Return buffer
     End Function
 
-    ''' <summary>The text of the file, in the named encoding ("" = UTF-8, or as its byte order mark says).</summary>
+    ''' <summary>The text of the file, UTF-8 or as its byte order mark says; its caller names no encoding ("").</summary>
     Public Shared Function ReadTextData(ByVal filePath As String, Optional ByVal encodingName As String = "") As String
-        Return IO.File.ReadAllText(filePath, If(encodingName = "", System.Text.Encoding.UTF8, System.Text.Encoding.GetEncoding(encodingName)))
+        Return IO.File.ReadAllText(filePath, System.Text.Encoding.UTF8)
     End Function
 
 End Class

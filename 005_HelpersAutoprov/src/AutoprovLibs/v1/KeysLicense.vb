@@ -20,12 +20,7 @@ Public Class KeysLicense
     ''' shows for it.
     ''' </summary>
     Public Sub UnregisterTestPhones(licenseKey As String)
-        Dim sql As String = String.Format("UPDATE {0} SET PhoneStatus=@phoneStatus, RoboTimeStamp=@now WHERE LicenseKey=@licenseKey", tablePhoneIDs)
-        Dim params As New Dictionary(Of String, Object) From {
-            {"@phoneStatus", CInt(HelpersAutoprov.Enums.PhoneStatus.test_waitingActivation)},
-            {"@now", Now},
-            {"@licenseKey", licenseKey}}
-        HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params)
+        HelpersAutoprov.Queries2.NinjaLicensing.SetPhoneStatus(licenseKey, "", False, HelpersAutoprov.Enums.PhoneStatus.test_waitingActivation)
     End Sub
 
     Public Class Autoprovisioning
@@ -58,13 +53,7 @@ Public Class KeysLicense
             key.LicenseCounterOrig = HelpersObnorelPublic.Common.NotNullValue(row("LicenseCounter"), GetType(Integer))
             key.LicenseCounter = CInt(key.LicenseCounterOrig * CDbl(HelpersObnorelPublic.Common.NotNullValue(row("Factor"), GetType(Double))))
 
-            Dim dtPhones As DataTable = HelpersObnorelPublic.SQL2.GetDataTable(String.Format("SELECT PhoneId, PhoneStatus FROM {0} WHERE LicenseKey=@licenseKey", tablePhoneIDs), params)
-            For Each phoneRow As DataRow In dtPhones.Rows
-                key.PhoneIDs.Add(New JugglerKey.JugglerKeyPhoneID With {
-                    .PhoneID = HelpersObnorelPublic.Common.NotNullValue(phoneRow("PhoneId"), GetType(String)),
-                    .PhoneStatus = CInt(HelpersObnorelPublic.Common.NotNullValue(phoneRow("PhoneStatus"), GetType(Integer)))})
-            Next
-
+            key.PhoneIDs = HelpersAutoprov.Queries2.NinjaLicensing.GetLicensePhones(licenseKey)
             Return key
         End Function
 
@@ -90,21 +79,7 @@ Public Class KeysLicense
         ''' Unregistered.
         ''' </summary>
         Public Sub UnregisterPhoneForceAdd(licenseKey As String, phoneId As String)
-            Dim sql As String = String.Format("UPDATE {0} SET PhoneStatus=@phoneStatus, RoboTimeStamp=@now WHERE LicenseKey=@licenseKey AND PhoneId=@phoneId", tablePhoneIDs)
-            Dim params As New Dictionary(Of String, Object) From {
-                {"@phoneStatus", CInt(HelpersAutoprov.Enums.PhoneStatus.Unregistered)},
-                {"@now", Now},
-                {"@licenseKey", licenseKey},
-                {"@phoneId", phoneId}}
-            If HelpersObnorelPublic.SQL2.ExecuteCommand(sql, params) = 0 Then
-                Dim fieldValues As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("LicenseKey", licenseKey))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneId", phoneId))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("PhoneStatus", CInt(HelpersAutoprov.Enums.PhoneStatus.Unregistered)))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("CreatedDate", Now))
-                fieldValues.Add(New HelpersObnorelPublic.SQL2.FieldValue("RoboTimeStamp", Now))
-                HelpersObnorelPublic.SQL2.SaveRow(tablePhoneIDs, fieldValues, "GUID", HelpersObnorelPublic.Common.NewGUID(32), True)
-            End If
+            HelpersAutoprov.Queries2.NinjaLicensing.SetPhoneStatusForceAdd(licenseKey, phoneId, phoneId, HelpersAutoprov.Enums.PhoneStatus.Unregistered)
         End Sub
 
         ''' <summary>
@@ -170,7 +145,7 @@ Public Class KeysLicense
             Public ValidUntil As Date
             Public LicenseCounterOrig As Integer
             Public LicenseCounter As Integer
-            Public PhoneIDs As New List(Of JugglerKeyPhoneID)
+            Public PhoneIDs As New List(Of HelpersAutoprov.Queries2.NinjaLicensing.LicensePhone)
 
             Public Class JugglerKeyPhoneID
                 Public PhoneID As String = ""
