@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net
 Imports Xunit
 Imports HelpersObnorelPublic
 
