@@ -98,7 +98,7 @@ Public Class ServicesTests
         Assert.Equal(agent, Svc("tmp_get_anything").Text)
     End Sub
 
-    ''' <summary>W8: the dump read back by the import: a deleted row comes back, the rows still there are skipped.</summary>
+    ''' <summary>W8: the dump read back by the import: a deleted row comes back, the rows still there are skipped; both refused outside RequestRemoteIPs.</summary>
     <Fact>
     Public Sub W8_DumpReadBackByImport()
         Dim account As String = NewId()
@@ -111,6 +111,14 @@ Public Class ServicesTests
 
         RunIn("DeleteAccount", account)
         Assert.Equal("0", RunIn("Count", "ninja_accounts;GUID='" & account & "'"))
+        RunIn("SetLicence", "ips=10.0.0.1")
+        Try
+            Assert.Contains("<ErrorCode>505</ErrorCode>", Svc("get_dump").Text)
+            Assert.Contains("<ErrorCode>505</ErrorCode>", Svc("import_data", dump.Body).Text)
+            Assert.Equal("0", RunIn("Count", "ninja_accounts;GUID='" & account & "'"))
+        Finally
+            RunIn("SetLicence", "")
+        End Try
         Dim import = Svc("import_data", dump.Body)
         Assert.Equal(String.Format("200 4 tables affected<br>1 inserts done.<br>{0} skip errors.", rows - 1), import.Status & " " & import.StatusText)
         Assert.Equal("1", RunIn("Count", "ninja_accounts;GUID='" & account & "' AND description='dump test'"))
@@ -126,7 +134,7 @@ Public Class ServicesTests
         Assert.Contains("filename=""readme.txt""", r.Headers)
     End Sub
 
-    ''' <summary>W11: two accounts with their credentials and PC info imported into the group; a malformed import changes nothing.</summary>
+    ''' <summary>W11: two accounts with their credentials and PC info imported into the group; a malformed or refused import changes nothing; a failed save is answered as an error.</summary>
     <Fact>
     Public Sub W11_ImportAccounts()
         Dim scheme As String = NewId(), group As String = NewId()
@@ -149,6 +157,18 @@ Public Class ServicesTests
         Svc("import_accounts", Text.Encoding.UTF8.GetBytes("<AccountsImport><SchemeGUID>"))
         Assert.Equal("2", RunIn("Count", where))
         Assert.Equal("2", RunIn("Count", "ninja_accounts;GroupGUID='" & group & "'"))
+
+        RunIn("SetLicence", "ips=10.0.0.1")
+        Try
+            Assert.Contains("<ErrorCode>505</ErrorCode>", Svc("import_accounts", Text.Encoding.UTF8.GetBytes(String.Format(xml, scheme, group, 1))).Text)
+            Assert.Equal("2", RunIn("Count", where))
+        Finally
+            RunIn("SetLicence", "")
+        End Try
+
+        ' A description longer than its column.
+        Dim failed = Svc("import_accounts", Text.Encoding.UTF8.GetBytes(String.Format(xml.Replace("first", New String("x"c, 101)), scheme, group, 1)))
+        Assert.Contains("<ErrorCode>111</ErrorCode>", failed.Text)
     End Sub
 
     ''' <summary>W13: a customer key made, listed with the customer's keys, and its counter lowered.</summary>

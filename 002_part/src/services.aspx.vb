@@ -232,13 +232,14 @@ Partial Class services
     End Sub
 
     Private Sub ResponseDbDump()
+        If Not IsAllowedToUseThisService(_license, Request) Then Exit Sub
         Dim dbt() As AutoprovConsts.dbTables = {dbTables.ninja_accounts, _
                                                      dbTables.ninja_groups, _
                                                      dbTables.ninja_params, _
                                                      dbTables.ninja_schemes _
                                                     }
         Dim dataExp() As Byte = Queries2.ImportExport.ExportDatabase(dbt, Nothing)
-        Dim dsLen As Integer = IIf(dataExp IsNot Nothing, dataExp.Length, "NULL")
+        Dim dsLen As Integer = If(dataExp IsNot Nothing, dataExp.Length, 0)
         ResponseBYTE(dataExp, "data.bin", ResponseType.Attachment, Nothing, False)
     End Sub
 
@@ -449,7 +450,7 @@ Partial Class services
         Dim xE As XmlElement = x.CreateElement("Error")
         xRoot.AppendChild(xE)
 
-        AppendNode(xE, "TimeStamp", Format(Now, "yyyy-MM-ddThh:mm:ss"))
+        AppendNode(xE, "TimeStamp", Format(Now, "yyyy-MM-ddTHH:mm:ss"))
         AppendNode(xE, "ErrorCode", errorCode)
         AppendNode(xE, "ErrorString", Replace([Enum].GetName(GetType(ResponseErrorType), errorCode), "_", " "))
         If exceptionMessage > "" Then AppendNode(xE, "Exception", exceptionMessage)
@@ -473,7 +474,7 @@ Partial Class services
     Private Sub AppendNode(ByVal parentNode As XmlElement, ByVal nodeName As String, ByVal innerXml As String)
         Dim xChild As XmlElement = parentNode.OwnerDocument.CreateElement(nodeName)
         parentNode.AppendChild(xChild)
-        xChild.InnerXml = innerXml
+        xChild.InnerText = innerXml
         xChild.IsEmpty = False
     End Sub
 
@@ -497,6 +498,7 @@ Partial Class services
         Try
             Dim inputStr As System.IO.Stream
             inputStr = Request.InputStream
+            If Not IsAllowedToUseThisService(_license, Request) Then inputStr.Close() : Exit Sub
             Dim buff1(inputStr.Length - 1) As Byte
             inputStr.Read(buff1, 0, inputStr.Length)
             Dim DS As DataSet = DeserializeDataset(buff1)
@@ -508,7 +510,7 @@ Partial Class services
             Dim msg As String = String.Format("{0} tables affected<br>{1} inserts done.<br>{2} skip errors.", tableCount, insertCount, skipCount)
             Response.StatusDescription = msg
         Catch ex As Exception
-
+            ResponseErrorXML(ResponseErrorType.Exception, False, "", ex.Message)
         End Try
     End Sub
 
@@ -522,6 +524,7 @@ Partial Class services
     End Sub
 
     Private Sub ImportAccounts()
+        If Not IsAllowedToUseThisService(_license, Request) Then Exit Sub
         Try
             Dim DS As New DataSet
             Dim xmlReader As New System.Xml.XmlTextReader(Request.InputStream)
@@ -560,7 +563,7 @@ Partial Class services
             Dim msg As String = String.Format("{0} inserts done.", insertCount)
             Response.StatusDescription = msg
         Catch ex As Exception
-
+            ResponseErrorXML(ResponseErrorType.Exception, False, "", ex.Message)
         End Try
     End Sub
 

@@ -67,7 +67,7 @@ Partial Public Class Queries2
         ''' One active account per Account row: its columns named as in ninja_accounts are taken,
         ''' its PcInfo rows become pcInfo ("name=value;" pairs), and its Credentials rows become the
         ''' account's credentials, numbered from 0 in their order. The accounts are saved all or none;
-        ''' insertCount is the number of accounts saved.
+        ''' insertCount is the number of accounts saved. A save that fails throws.
         ''' </summary>
         Public Shared Sub ImportAccounts(ByRef insertCount As Integer, schemeGUID As String, groupGUID As String, tabAccount As DataTable, tabPcInfo As DataTable, tabCredentials As DataTable)
             Dim accounts As New ArrayList, credentials As New ArrayList
@@ -99,9 +99,10 @@ Partial Public Class Queries2
                     index += 1
                 Next
             Next
-            If accounts.Count = 0 OrElse Not HelpersObnorelPublic.SQL2.SaveMultiRow(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), accounts, "GUID", GetType(String), 0) Then Return
+            If accounts.Count = 0 Then Return
+            If Not HelpersObnorelPublic.SQL2.SaveMultiRow(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), accounts, "GUID", GetType(String), 0) Then Throw New Exception("The accounts could not be saved.")
             insertCount += accounts.Count
-            If credentials.Count > 0 Then HelpersObnorelPublic.SQL2.SaveMultiRow(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), credentials, "GUID", GetType(String), 0)
+            If credentials.Count > 0 AndAlso Not HelpersObnorelPublic.SQL2.SaveMultiRow(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), credentials, "GUID", GetType(String), 0) Then Throw New Exception("The credentials could not be saved.")
         End Sub
 
         Private Shared Sub AddColumns(fieldValues As List(Of HelpersObnorelPublic.SQL2.FieldValue), row As DataRow, ParamArray names() As String)
