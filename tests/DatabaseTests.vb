@@ -51,7 +51,7 @@ Public Class DatabaseTests
                            app.AllKeys.Contains("Application_Unknown") AndAlso app("Application_Unknown") Is Nothing)
     End Function
 
-    ''' <summary>L5 on MariaDB: every table of the MySQL check with its columns, a cut table completed, a second run the same.</summary>
+    ''' <summary>L5 on MariaDB: every table of the MySQL check with its columns, a cut table completed, cut columns back in their place, logged values kept, a second run the same.</summary>
     <Fact>
     Public Sub SchemaCheckAndSeedOnMariaDB()
         Assert.Equal("", Run("SchemaAndSeedOnMySQL"))
@@ -66,7 +66,22 @@ Public Class DatabaseTests
     Public Shared Function SchemaAndSeedOnMySQL() As String
         ' The MySQL check declares every table but the two xwcg ones (licensing and intern request tables included here).
         Dim tables = [Enum].GetNames(GetType(AutoprovConsts.dbTables)).Where(Function(t) Not t.StartsWith("ninja_xwcg")).ToList()
-        Return SchemaAndSeed(tables)
+        HelpersAutoprov.Queries.CheckDB.CheckDbTables(HelpersAutoprov.XLicense.Enums.ServerType.Primary, True, True)
+        Dim logGUID As String = Common.NewGUID(32)
+        Save("ninja_logs", logGUID, "reqID", "R-L5")
+        ' "table:column:the column it follows"
+        Dim cuts() As String = {"ninja_accounts:intUsername:pollIndex", "ninja_account_credentials:RoboTimeStamp:Password", "ninja_groups:params:pollIndex",
+            "ninja_params:Deleted:params", "ninja_keys_license_codes:CreatedDate:CustomerNumber2", "ninja_keys_license_codes_params:Params:LicenseCodeGUID"}
+        For Each c In cuts
+            SQL2.ExecuteCommand(String.Format("ALTER TABLE {0} DROP {1}", c.Split(":"c)(0), c.Split(":"c)(1)))
+        Next
+        Dim problems As String = SchemaAndSeed(tables)
+        For Each c In cuts
+            Dim cols = SQL2.SELECT_FROM_TABLE(c.Split(":"c)(0), "*", "", , "1=0").Columns
+            If cols.IndexOf(c.Split(":"c)(1)) <> cols.IndexOf(c.Split(":"c)(2)) + 1 Then problems &= vbLf & "misplaced " & c
+        Next
+        If SQL2.SELECT_COUNT_FROM_TABLE("ninja_logs", String.Format("GUID='{0}' AND reqID='R-L5'", logGUID)) <> 1 Then problems &= vbLf & "reqID lost"
+        Return problems
     End Function
 
     Public Shared Function SchemaAndSeedOnSQLite() As String
@@ -80,7 +95,9 @@ Public Class DatabaseTests
                 "ninja_configuration", "ninja_contact_groups", "ninja_contacts", "ninja_files", "ninja_forms", "ninja_groups", "ninja_logs",
                 "ninja_message_editor", "ninja_messages", "ninja_params", "ninja_poll_requests", "ninja_poll_messages", "ninja_poll_reload",
                 "ninja_poll_counter", "ninja_schemes"}
-            Return SchemaAndSeed(tables)
+            Dim problems As String = SchemaAndSeed(tables)
+            If SQL2.SELECT_FROM_TABLE("ninja_files", "*", "", , "1=0").Columns("FileSize").DataType IsNot GetType(Long) Then problems &= vbLf & "FileSize not a number"
+            Return problems
         Finally
             app("AppDbConnections") = mysql
         End Try
@@ -124,7 +141,7 @@ Public Class DatabaseTests
     ''' </summary>
     <Fact>
     Public Sub PollDataAndProfilesFromWrittenRows()
-        Assert.Equal("scheme,group,account|salt-L6|True|\WebApp\ParamSalt=salt-L6;\Num=1|True|a.txt:3|a.txt:-|True|L6 scheme|", Run("PollDataAndProfiles"))
+        Assert.Equal("scheme,group,account,reload|salt-L6|True|\WebApp\ParamSalt=salt-L6;\Num=1|True|a.txt:3|a.txt:-|True|L6 scheme|", Run("PollDataAndProfiles"))
     End Sub
 
     Public Shared Function PollDataAndProfiles() As String
@@ -138,6 +155,8 @@ Public Class DatabaseTests
             Save("ninja_accounts", b & "a0", "SchemeGUID", id, "GroupGUID", b & "g0", "active", 1, "Deleted", 0)
             Save("ninja_files", b & "f1", "SchemeGUID", id, "FileName", "a.txt", "FileSize", 3, "FileBytes", New Byte() {1, 2, 3}, "CreatedDate", Now)
             Save("ninja_files", b & "f2", "SchemeGUID", id, "FileName", "b.txt", "FileSize", 0, "FileBytes", New Byte() {}, "CreatedDate", Now)
+            Save("ninja_poll_reload", b & "r0", "SchemeGUID", id, "PollActionID", "1", "PollDateLimit", Now.AddDays(1))
+            Save("ninja_poll_reload", b & "r1", "SchemeGUID", gone, "PollActionID", "1", "PollDateLimit", Now.AddDays(1))
 
             HelpersAutoprov.Queries.CheckDB.CheckDefaultAgent()
             Dim poll As DataSet = HelpersAutoprov.Queries.GlobalQueries.GetPollData()
@@ -145,6 +164,7 @@ Public Class DatabaseTests
             If poll.Tables("PollSchemes").Select(String.Format("GUID='{0}'", id)).Length = 1 AndAlso poll.Tables("PollSchemes").Select(String.Format("GUID='{0}'", gone)).Length = 0 Then found.Add("scheme")
             If poll.Tables("PollGroups").Select(String.Format("SchemeGUID='{0}'", id)).Length = 1 Then found.Add("group")
             If poll.Tables("PollAccounts").Select(String.Format("GroupGUID='{0}g0'", b)).Length = 1 Then found.Add("account")
+            If poll.Tables("PollReloads").Select(String.Format("GUID LIKE '{0}r%'", b)).Length = 1 AndAlso poll.Tables("PollReloads").Select(String.Format("GUID='{0}r0'", b)).Length = 1 Then found.Add("reload")
 
             Dim salts = HelpersAutoprov.Queries.GlobalQueries.GetBrandsParamSalts()
             Dim salt As String = String.Join(",", salts.Where(Function(s) s.SchemeGUID = id OrElse s.SchemeGUID = gone).Select(Function(s) s.SaltKey))
@@ -165,7 +185,7 @@ Public Class DatabaseTests
                                String.Join(",", withBytes.Where(Function(f) f.FileBytes IsNot Nothing AndAlso f.FileBytes.Length = 3).Select(Function(f) f.FileName & ":-")),
                                HelpersAutoprov.Queries.GlobalQueries.GetFirstAgentGUID() > "", scheme.Description, unknown.GUID)
         Finally
-            For Each t In {"ninja_schemes", "ninja_params", "ninja_groups", "ninja_accounts", "ninja_files"}
+            For Each t In {"ninja_schemes", "ninja_params", "ninja_groups", "ninja_accounts", "ninja_files", "ninja_poll_reload"}
                 SQL2.ExecuteCommand(String.Format("DELETE FROM {0} WHERE GUID LIKE @b", t), New Dictionary(Of String, Object) From {{"@b", b & "%"}})
             Next
             HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_Profiles", True)

@@ -122,11 +122,11 @@ Public Class LibraryTests
         End Try
     End Function
 
-    ''' <summary>Missing rows get defaults, unreadable files fall back to defaults; config.ini broken or missing is replaced by a default one.</summary>
+    ''' <summary>Missing rows get defaults, unreadable files fall back to defaults; a broken config.ini is left as it is, the loaded configuration kept or else a default one used; a missing one is written with the defaults.</summary>
     <Fact>
     Public Sub ConfigurationFilesFallBackToDefaults()
         Assert.Equal("True|Mine|7|20|C:\NinjaAutoprovAppData\Setups\|False|8|D:\Setups\|FileNotFoundException#" &
-                     "0|120|False|Phone licenses|PhoneLicenses|True|True#0|True", SiteHost.Site().Run(T, "ConfigurationDefaultsRun"))
+                     "1|0|120|False|Phone licenses|PhoneLicenses|no xml|True#0|True", SiteHost.Site().Run(T, "ConfigurationDefaultsRun"))
     End Sub
 
     Public Shared Function ConfigurationDefaultsRun() As String
@@ -153,10 +153,12 @@ Public Class LibraryTests
         Try
             File.Delete(backup)
             File.WriteAllText(iniPath, "no xml")
+            Dim kept = AutoprovLibs.v2.Config.GetConfig(True)
+            HttpContext.Current.Application.Remove("Application_Configuration")
             Dim broken = AutoprovLibs.v2.Config.GetConfig(True)
             Dim sync = broken.ServerSyncs(0)
-            Dim brokenText = String.Join("|", broken.dbConnections.Count, broken.PollCounterTimer, sync.Enabled, sync.Description, sync.Type,
-                                         File.ReadAllText(iniPath).Contains("<PollCounterTimer>120<"), File.ReadAllText(backup) = "no xml")
+            Dim brokenText = String.Join("|", kept.dbConnections.Count, broken.dbConnections.Count, broken.PollCounterTimer, sync.Enabled, sync.Description, sync.Type,
+                                         File.ReadAllText(iniPath), File.ReadAllText(backup) = "no xml")
             File.Delete(iniPath)
             Dim missing = AutoprovLibs.v2.Config.GetConfig(True)
             Return sys & "#" & brokenText & "#" & missing.dbConnections.Count & "|" & File.Exists(iniPath)

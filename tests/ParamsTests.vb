@@ -12,7 +12,7 @@ Public Class ParamsTests
     Public Sub ParameterListsJob()
         Assert.Equal("\SkipList=\DesktopSharing\Enabled=NEVER::\Tapi\Enabled=NEVER|\DesktopSharing\Enabled=0|\Tapi\Enabled=0|\WebApp\Url=http://prov.example/|#14#" &
                      "\Tapi\Enabled=1|\SkipList=\Tapi\Enabled=EXISTS::\P2PEncryption\Enabled=NEVER|\Custom=x|\Url=http://prov.example/#" &
-                     "\SkipList=\Tapi\Enabled=NEVER::\P2PEncryption\Enabled=EXISTS|",
+                     "\SkipList=\Tapi\Enabled=NEVER::\P2PEncryption\Enabled=EXISTS|#\SkipList=\Tapi\Enabled=NEVER|",
                      SiteHost.Site().Run(T, "ParameterListsRun"))
     End Sub
 
@@ -31,10 +31,11 @@ Public Class ParamsTests
                                                  "\Tapi\Enabled=1" & NL & "\Url=%license_prov_uri%", "\Custom=x")
             PhoneParams.SetAprSkipValue(apr, Params.GetParamString(Params.Parameter.Tapi__Enabled, False), Enums.SkipListValue.Exists)
 
-            ' a skip list that SetSkipValue made, read back alone
+            ' a skip list that SetSkipValue made, read back alone; one stored with a trailing "::"
             Dim skip = "\SkipList=\Tapi\Enabled=NEVER"
             Params.SetSkipValue(skip, "\P2PEncryption\Enabled", "EXISTS", True)
-            Return RegularExpressions.Regex.Replace(merged & "#" & always & "#" & PhoneParams.SerializeAprParams(apr) & "#" & Params.getParams(skip, "", ""), "::[^:|]*=ALWAYS", "")
+            Return RegularExpressions.Regex.Replace(merged & "#" & always & "#" & PhoneParams.SerializeAprParams(apr) & "#" & Params.getParams(skip, "", "") & "#" &
+                                                    Params.getParams("\SkipList=\Tapi\Enabled=NEVER::", "", ""), "::[^:|]*=ALWAYS", "")
         Finally
             app("Application_License") = New XLicense.Lic()
         End Try

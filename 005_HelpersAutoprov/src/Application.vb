@@ -111,6 +111,7 @@ Public Class Application
             End If
         Catch ex As Exception
             Log.WriteLog("SetApplicationGlobalVariable", String.Format("Application({0}). Error: {1}", varName, ex.Message))
+            app_object.UnLock()
         End Try
 
 

@@ -108,7 +108,7 @@ Partial Public Class Queries
 
                 fields.Add(New TableField("priorPoll", FieldType.b, "description", False, "", False, False))
                 fields.Add(New TableField("pollIndex", FieldType.c5, "priorPoll", False, "", False, False))
-                fields.Add(New TableField("params", FieldType.c4000, "pollForceMessage", False, "", False, False))
+                fields.Add(New TableField("params", FieldType.c4000, "pollIndex", False, "", False, False))
 
                 fields.Add(New TableField("Deleted", FieldType.b, "params", False, "", False, False))
                 fields.Add(New TableField("RoboTimeStamp", FieldType.ts, "Deleted", True, "", False, False))
@@ -163,9 +163,9 @@ Partial Public Class Queries
 
                 ' This block has its own Try, so it runs even when the MODIFY above failed.
                 Try
-                    ' MySQL rejects dropping a column that no longer exists, so after the first
-                    ' successful run this statement fails each time and the Catch absorbs it.
-                    Dim strQuery As String = String.Format("ALTER TABLE {0} DROP reqID;", tblName)
+                    ' reqID gets its declared VARCHAR(255) in place, keeping the logged values. On a
+                    ' table without the column this fails, and the table check below adds it.
+                    Dim strQuery As String = String.Format("ALTER TABLE {0} MODIFY {1} {2} NOT NULL DEFAULT '';", tblName, "reqID", "VARCHAR(255)")
                     HelpersObnorelPublic.SQL2.ExecuteCommand(strQuery)
                 Catch ex As Exception
                     'Pass
@@ -228,7 +228,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("lcid", FieldType.i, "paramsType", False, "", False, False))
                 fields.Add(New TableField("messageType", FieldType.c5, "lcid", False, "", False, False))
                 fields.Add(New TableField("params", FieldType.c4000, "messageType", False, "", False, False))
-                fields.Add(New TableField("Deleted", FieldType.b, "messageXML", False, "", False, False))
+                fields.Add(New TableField("Deleted", FieldType.b, "params", False, "", False, False))
                 fields.Add(New TableField("RoboTimeStamp", FieldType.ts, "Deleted", True, "", False, False))
 
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_params), fields)

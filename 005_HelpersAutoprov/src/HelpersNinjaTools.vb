@@ -59,6 +59,7 @@ Public Class HelpersNinjaTools
         Dim outBuff(inBuff.Length - 1) As Byte
 
         Dim success = NinjaTools.DecryptBuffer(inBuff, outBuff, salt, cryptType)
+        If Not success Then Return Nothing
 
         Return outBuff
     End Function

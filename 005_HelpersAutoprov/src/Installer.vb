@@ -65,6 +65,7 @@ Public Class Installer
                 dsEntry.Invoke("AppCreate3", VpInvokeParams)
 
                 dsEntry.Properties("AppIsolated")(0) = "2"
+                dsEntry.CommitChanges()
 
             Else
 

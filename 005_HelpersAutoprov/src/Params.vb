@@ -304,6 +304,7 @@ Public Class Params
                 Dim paramsToMove As ArrayList = New ArrayList
 
                 For Each sp As String In Split(new_skiplist, "::")
+                    If sp = "" Then Continue For
                     Dim pname As String = Microsoft.VisualBasic.Left(sp, sp.IndexOf("="))
                     Dim pvalue As String = Microsoft.VisualBasic.Right(sp, sp.Length - sp.IndexOf("=") - 1)
 

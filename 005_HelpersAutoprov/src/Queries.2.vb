@@ -179,7 +179,7 @@ Partial Public Class Queries
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("Company",                 SQL2.MySQL.CheckDB.FieldType.LongText,  "Lastname",                   False,  "",         False,  False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("CustomerNumber2",         SQL2.MySQL.CheckDB.FieldType.VarChar,   "Company",                    False,  "",         False,  False))
 
-                Fields.Add(New SQL2.MySQL.CheckDB.TableField("CreatedDate",             SQL2.MySQL.CheckDB.FieldType.DateTime,   "Company",                    False,  "",         False,  False))
+                Fields.Add(New SQL2.MySQL.CheckDB.TableField("CreatedDate",             SQL2.MySQL.CheckDB.FieldType.DateTime,   "CustomerNumber2",                    False,  "",         False,  False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("ChangedDate",             SQL2.MySQL.CheckDB.FieldType.DateTime,   "CreatedDate",                    False,  "",         False,  False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp",           SQL2.MySQL.CheckDB.FieldType.TimeStamp,  "ChangedDate",                    True,   "",         False,  False))
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes), Fields)
@@ -222,7 +222,7 @@ Partial Public Class Queries
                 Dim Fields As New ArrayList
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("GUID",            SQL2.MySQL.CheckDB.FieldType.VarChar,  "",     False, "", True, False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("LicenseCodeGUID", SQL2.MySQL.CheckDB.FieldType.VarChar, "GUID",      False, "", False, False))
-                Fields.Add(New SQL2.MySQL.CheckDB.TableField("Params",          SQL2.MySQL.CheckDB.FieldType.LongText, "IsActive",      False, "", False, False))
+                Fields.Add(New SQL2.MySQL.CheckDB.TableField("Params",          SQL2.MySQL.CheckDB.FieldType.LongText, "LicenseCodeGUID",      False, "", False, False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("CreatedDate",     SQL2.MySQL.CheckDB.FieldType.DateTime, "Params",      False, "", False, False))
                 Fields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp",   SQL2.MySQL.CheckDB.FieldType.TimeStamp,"CreatedDate",      True, "", False, False))
 

@@ -161,7 +161,7 @@ Partial Public Class Queries
 
             'RELOADS
             Dim fieldListReloads As String = "GUID, SchemeGUID, AccountGUID, PollActionID, PollDateLimit"
-            Dim filterReloads As String = String.Format("PollActionID>'' AND {1}", schemeMemberGUIDs, Common.FieldDateLimit("PollDateLimit"))
+            Dim filterReloads As String = String.Format("SchemeGUID IN ({0}) AND PollActionID>'' AND {1}", schemeMemberGUIDs, Common.FieldDateLimit("PollDateLimit"))
             Dim dtReloads As DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(dbTables.PollReload, fieldListReloads, "", , filterReloads, 0)
 
             'MESSAGES

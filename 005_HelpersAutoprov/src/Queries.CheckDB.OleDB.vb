@@ -173,7 +173,7 @@ Partial Public Class Queries
                 fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("SchemeGUID", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtGUID, "", False))
 
                 fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("active", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtBool, "0", False))
-                fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("description", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtShortStr, "0", False))
+                fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("description", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtShortStr, "", False))
                 fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("priorPoll", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtBool, "0", False))
                 fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("pollIndex", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtInt, "0", False))
                 fields.Add(New HelpersObnorelPublic.SQL2.OleDB.CheckDB.TableField("params", HelpersObnorelPublic.SQL2.OleDB.CheckDB.FieldType.dtMemo, "", False))

@@ -60,7 +60,7 @@ Partial Public Class Queries
                     .Add(New TableField("GUID", FieldType.Text, "", True, False))
                     .Add(New TableField("SchemeGUID", FieldType.Text, "", False, False))
                     .Add(New TableField("FileName", FieldType.Text, "", False, False))
-                    .Add(New TableField("FileSize", FieldType.OleDbDateTime, "0", False, False))
+                    .Add(New TableField("FileSize", FieldType.Integer, "0", False, False))
                     .Add(New TableField("FileBytes", FieldType.Blob, "", False, False))
                     ' OleDbDate(Nothing, True) runs once, when this list is built, so every check
                     ' passes the value it returns at that moment as the default.
@@ -99,7 +99,7 @@ Partial Public Class Queries
                     .Add(New TableField("GUID", FieldType.Text, "", True, False))
                     .Add(New TableField("SchemeGUID", FieldType.Text, "", False, False))
                     .Add(New TableField("active", FieldType.Integer, "0", False, False))
-                    .Add(New TableField("description", FieldType.Text, "0", False, False))
+                    .Add(New TableField("description", FieldType.Text, "", False, False))
                     .Add(New TableField("priorPoll", FieldType.Integer, "0", False, False))
                     .Add(New TableField("pollIndex", FieldType.Integer, "0", False, False))
                     .Add(New TableField("params", FieldType.Text, "", False, False))

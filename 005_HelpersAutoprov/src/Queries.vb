@@ -268,7 +268,7 @@ Partial Public Class Queries
         fields.Add(New SQL2.MySQL.CheckDB.TableField("active", SQL2.MySQL.CheckDB.FieldType.BOOLEAN0, "GroupGUID", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("description", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "active", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("pollIndex", SQL2.MySQL.CheckDB.FieldType.INT3, "description", False, "", False, False))
-        fields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "AccountCredetialsGUID", False, "", False, False))
+        fields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "pollIndex", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("intPassword", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "intUsername", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("pcInfo", SQL2.MySQL.CheckDB.FieldType.VARCHAR255, "intPassword", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("CostUnit", SQL2.MySQL.CheckDB.FieldType.VARCHAR255, "pcInfo", False, "", False, False))
@@ -287,7 +287,7 @@ Partial Public Class Queries
         fields.Add(New SQL2.MySQL.CheckDB.TableField("Username", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "DisplayName", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("AuthUsername", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "Username", False, "", False, False))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("Password", SQL2.MySQL.CheckDB.FieldType.VARCHAR100, "AuthUsername", False, "", False, False))
-        fields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", SQL2.MySQL.CheckDB.FieldType.ROBOTIMESTAMP, "Deleted", False, "", False, False))
+        fields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", SQL2.MySQL.CheckDB.FieldType.ROBOTIMESTAMP, "Password", False, "", False, False))
 
         SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), fields)
       End Sub

@@ -55,13 +55,13 @@ Public Class Config
                 ' config file exists, let's try to load it
                 Try
                     Dim confXml As String = HelpersObnorelPublic.InOut.ReadTextData(confFilepath, "")
-                    retVal = HelpersObnorelPublic.Data.XMLtoGeneric(Of Structures.Config)(confXml, "NinjaAutoprov")
+                    retVal = If(HelpersObnorelPublic.Data.XMLtoGeneric(Of Structures.Config)(confXml, "NinjaAutoprov"), retVal)
                     If retVal Is Nothing Then
                         confCreate = True
                     End If
 
                 Catch ex As Exception
-                    confCreate = True
+                    confCreate = retVal Is Nothing
                 End Try
             End If
         End If
@@ -111,7 +111,7 @@ Public Class Config
             .LogSoftwarePatchInfo = False,
             .ServerSyncs = _syncTypes
         }
-        SaveConfig(retVal)
+        If Not IO.File.Exists(GetConfigFilePath()) Then SaveConfig(retVal)
         Return retVal
     End Function
 End Class
