@@ -73,12 +73,14 @@ Public Class DatabaseTests
         Dim cuts() As String = {"ninja_accounts:intUsername:pollIndex", "ninja_account_credentials:RoboTimeStamp:Password", "ninja_groups:params:pollIndex",
             "ninja_params:Deleted:params", "ninja_keys_license_codes:CreatedDate:CustomerNumber2", "ninja_keys_license_codes_params:Params:LicenseCodeGUID"}
         For Each c In cuts
-            SQL2.ExecuteCommand(String.Format("ALTER TABLE {0} DROP {1}", c.Split(":"c)(0), c.Split(":"c)(1)))
+            Dim cut() As String = c.Split(":"c)
+            SQL2.ExecuteCommand(String.Format("ALTER TABLE {0} DROP {1}", cut(0), cut(1)))
         Next
         Dim problems As String = SchemaAndSeed(tables)
         For Each c In cuts
-            Dim cols = SQL2.SELECT_FROM_TABLE(c.Split(":"c)(0), "*", "", , "1=0").Columns
-            If cols.IndexOf(c.Split(":"c)(1)) <> cols.IndexOf(c.Split(":"c)(2)) + 1 Then problems &= vbLf & "misplaced " & c
+            Dim cut() As String = c.Split(":"c)
+            Dim cols = SQL2.SELECT_FROM_TABLE(cut(0), "*", "", , "1=0").Columns
+            If cols.IndexOf(cut(1)) <> cols.IndexOf(cut(2)) + 1 Then problems &= vbLf & "misplaced " & c
         Next
         If SQL2.SELECT_COUNT_FROM_TABLE("ninja_logs", String.Format("GUID='{0}' AND reqID='R-L5'", logGUID)) <> 1 Then problems &= vbLf & "reqID lost"
         Return problems
