@@ -303,7 +303,7 @@ Public Class LibraryTests
             Next
         Next
         Assert.NotEqual(Global.Resources.res_1031.license_div_loading, Global.Resources.res_1036.license_div_loading)
-        Dim pfx = Path.Combine(Path.GetDirectoryName(GetType(LibraryTests).Assembly.Location), "..", "..", "001_Resources", "src", "signtool_certificate.pfx")
+        Dim pfx = Path.Combine(Path.GetDirectoryName(GetType(LibraryTests).Assembly.Location), "..", "..", "Resources", "signtool_certificate.pfx")
         Assert.Equal(File.ReadAllBytes(pfx), Global.Resources.res_files.signtool_certificate)
     End Sub
 #End Region

@@ -3,7 +3,7 @@ Imports System.Resources
 Namespace Helpers
 
     ''' <summary>
-    ''' Localized texts of the licence page from the Resources assembly (001_Resources). A key is
+    ''' Localized texts of the licence page from the Resources assembly. A key is
     ''' "license_" followed by the name, the control's ID, or an enum member's Description.
     ''' </summary>
     Public Class Resources
