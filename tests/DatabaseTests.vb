@@ -3,7 +3,7 @@ Imports Xunit
 Imports HelpersObnorelPublic
 
 ''' <summary>
-''' L4 application state, L5 the schema check and seed on MariaDB and SQLite, L6 poll data and profiles,
+''' Application state, the schema check and seed on MariaDB and SQLite, poll data and profiles,
 ''' run in the hosted site through SiteHost.Run.
 ''' </summary>
 Public Class DatabaseTests
@@ -14,7 +14,7 @@ Public Class DatabaseTests
         Return SiteHost.Site().Run(type, name)
     End Function
 
-    ''' <summary>L4: what Application_Start loaded, the connection list kept or read again, a value built on Get but not stored, cached poll data rebuilt when incomplete.</summary>
+    ''' <summary>What Application_Start loaded, the connection list kept or read again, a value built on Get but not stored, cached poll data rebuilt when incomplete.</summary>
     <Fact>
     Public Sub ApplicationStateKeepsAndRebuildsValues()
         Assert.Equal("True|True|True|MySQL|120|True|PollSchemes,PollGroups,PollAccounts,PollReloads,PollMessages,PollMessageEditor|True|False|True", Run("ApplicationState"))
@@ -51,13 +51,13 @@ Public Class DatabaseTests
                            app.AllKeys.Contains("Application_Unknown") AndAlso app("Application_Unknown") Is Nothing)
     End Function
 
-    ''' <summary>L5 on MariaDB: every table of the MySQL check with its columns, a cut table completed, cut columns back in their place, logged values kept, a second run the same.</summary>
+    ''' <summary>The schema check on MariaDB: every table of the MySQL check with its columns, a cut table completed, cut columns back in their place, logged values kept, a second run the same.</summary>
     <Fact>
     Public Sub SchemaCheckAndSeedOnMariaDB()
         Assert.Equal("", Run("SchemaAndSeedOnMySQL"))
     End Sub
 
-    ''' <summary>L5 on SQLite, on a new database file: the tables created, the seed made once.</summary>
+    ''' <summary>The schema check on SQLite, on a new database file: the tables created, the seed made once.</summary>
     <Fact>
     Public Sub SchemaCheckAndSeedOnSQLite()
         Assert.Equal("", Run("SchemaAndSeedOnSQLite"))
@@ -68,7 +68,7 @@ Public Class DatabaseTests
         Dim tables = [Enum].GetNames(GetType(AutoprovConsts.dbTables)).Where(Function(t) Not t.StartsWith("ninja_xwcg")).ToList()
         HelpersAutoprov.Queries.CheckDB.CheckDbTables(HelpersAutoprov.XLicense.Enums.ServerType.Primary, True, True)
         Dim logGUID As String = Common.NewGUID(32)
-        Save("ninja_logs", logGUID, "reqID", "R-L5")
+        Save("ninja_logs", logGUID, "reqID", "R-check")
         ' "table:column:the column it follows"
         Dim cuts() As String = {"ninja_accounts:intUsername:pollIndex", "ninja_account_credentials:RoboTimeStamp:Password", "ninja_groups:params:pollIndex",
             "ninja_params:Deleted:params", "ninja_keys_license_codes:CreatedDate:CustomerNumber2", "ninja_keys_license_codes_params:Params:LicenseCodeGUID"}
@@ -82,7 +82,7 @@ Public Class DatabaseTests
             Dim cols = SQL2.SELECT_FROM_TABLE(cut(0), "*", "", , "1=0").Columns
             If cols.IndexOf(cut(1)) <> cols.IndexOf(cut(2)) + 1 Then problems &= vbLf & "misplaced " & c
         Next
-        If SQL2.SELECT_COUNT_FROM_TABLE("ninja_logs", String.Format("GUID='{0}' AND reqID='R-L5'", logGUID)) <> 1 Then problems &= vbLf & "reqID lost"
+        If SQL2.SELECT_COUNT_FROM_TABLE("ninja_logs", String.Format("GUID='{0}' AND reqID='R-check'", logGUID)) <> 1 Then problems &= vbLf & "reqID lost"
         Return problems
     End Function
 
@@ -138,20 +138,20 @@ Public Class DatabaseTests
     End Function
 
     ''' <summary>
-    ''' L6 on rows written here: an active brand scheme with its salt and number params, a group, an account and two
+    ''' Poll data and profiles on rows written here: an active brand scheme with its salt and number params, a group, an account and two
     ''' files (one empty); a deleted scheme that no query may return.
     ''' </summary>
     <Fact>
     Public Sub PollDataAndProfilesFromWrittenRows()
-        Assert.Equal("scheme,group,account,reload|salt-L6|True|\WebApp\ParamSalt=salt-L6;\Num=1|True|a.txt:3|a.txt:-|True|L6 scheme|", Run("PollDataAndProfiles"))
+        Assert.Equal("scheme,group,account,reload|salt-poll|True|\WebApp\ParamSalt=salt-poll;\Num=1|True|a.txt:3|a.txt:-|True|poll scheme|", Run("PollDataAndProfiles"))
     End Sub
 
     Public Shared Function PollDataAndProfiles() As String
-        Dim b As String = Common.NewGUID(30), id As String = b & "s0", gone As String = b & "s1", phone As String = "L6-" & b
+        Dim b As String = Common.NewGUID(30), id As String = b & "s0", gone As String = b & "s1", phone As String = "ph-" & b
         Try
-            Save("ninja_schemes", id, "Description", "L6 scheme", "active", 1, "isBrand", 1, "phoneId", phone, "Deleted", 0)
-            Save("ninja_schemes", gone, "Description", "L6 deleted", "active", 1, "isBrand", 1, "phoneId", phone, "Deleted", 1)
-            Save("ninja_params", b & "p9", "SchemeGUID", id, "active", 1, "paramsType", 9, "params", "\WebApp\ParamSalt=salt-L6", "Deleted", 0)
+            Save("ninja_schemes", id, "Description", "poll scheme", "active", 1, "isBrand", 1, "phoneId", phone, "Deleted", 0)
+            Save("ninja_schemes", gone, "Description", "poll deleted", "active", 1, "isBrand", 1, "phoneId", phone, "Deleted", 1)
+            Save("ninja_params", b & "p9", "SchemeGUID", id, "active", 1, "paramsType", 9, "params", "\WebApp\ParamSalt=salt-poll", "Deleted", 0)
             Save("ninja_params", b & "p0", "SchemeGUID", id, "active", 1, "paramsType", 0, "params", "\Num=1", "Deleted", 0)
             Save("ninja_groups", b & "g0", "SchemeGUID", id, "active", 1, "Deleted", 0)
             Save("ninja_accounts", b & "a0", "SchemeGUID", id, "GroupGUID", b & "g0", "active", 1, "Deleted", 0)
@@ -178,7 +178,7 @@ Public Class DatabaseTests
             Dim files = HelpersAutoprov.Queries.DB.Files.GetFiles(id, False)
             Dim withBytes = HelpersAutoprov.Queries.DB.Files.GetFiles(id, True)
             Dim scheme = AutoprovLibs.v2.Queries.Scheme.GetScheme(phone)
-            Dim unknown = AutoprovLibs.v2.Queries.Scheme.GetScheme("L6-none")
+            Dim unknown = AutoprovLibs.v2.Queries.Scheme.GetScheme("ph-none")
 
             Return String.Join("|", String.Join(",", found), salt, profile.Scheme.GUID = id,
                                profile.NameParams & ";" & profile.NumParams,

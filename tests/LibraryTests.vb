@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports HelpersAutoprov
 
-''' <summary>The library's public calls L2, L3, L10, L11, L12 and L14 (L1 is in ParamsTests).</summary>
+''' <summary>The library's public calls (the parameter lists are in ParamsTests).</summary>
 Public Class LibraryTests
     Private Const T As String = "Tests.LibraryTests, Tests"
     Private Const DataFolder As String = "C:\NinjaAutoprovAppData\"
@@ -13,7 +13,7 @@ Public Class LibraryTests
         Return String.Join(",", table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(column))))
     End Function
 
-#Region "L2 the parameter template base_params.xml"
+#Region "The parameter template base_params.xml"
     ''' <summary>The template, copied from App_Data, read by XmlParams and XmlParams2; its defaults are Params.DefaultValues.</summary>
     <Fact>
     Public Sub ParameterTemplateJob()
@@ -86,7 +86,7 @@ Public Class LibraryTests
     End Function
 #End Region
 
-#Region "L3 configuration files"
+#Region "Configuration files"
     ''' <summary>system.config made with its defaults and read; config.ini read, backed up, changed and saved; the connections converted.</summary>
     <Fact>
     Public Sub ConfigurationFilesJob()
@@ -169,7 +169,7 @@ Public Class LibraryTests
     End Function
 #End Region
 
-#Region "L10 setups"
+#Region "Setups"
     ''' <summary>File and archive names from the params and the licence's brands; the setup template picked by version; the version rules.</summary>
     <Fact>
     Public Sub SetupsJob()
@@ -229,7 +229,7 @@ Public Class LibraryTests
     End Sub
 #End Region
 
-#Region "L11 service URLs"
+#Region "Service URLs"
     ''' <summary>A service URL built for another instance, and the service a request's first query item names.</summary>
     <Fact>
     Public Sub ServiceUrlsJob()
@@ -257,7 +257,7 @@ Public Class LibraryTests
     End Function
 #End Region
 
-#Region "L12 helpers"
+#Region "Helpers"
     ''' <summary>File paths and the server's URL from the request; CPU ids, the MelvaRex customers, APR dates and table names.</summary>
     <Fact>
     Public Sub HelpersJob()
@@ -293,7 +293,7 @@ Public Class LibraryTests
 
 #End Region
 
-#Region "L14 resources"
+#Region "Resources"
     ''' <summary>Every text of the German and French licence page resources, and the signing certificate of res_files.</summary>
     <Fact>
     Public Sub ResourcesJob()

@@ -3,7 +3,7 @@ Imports HelpersObnorelPublic
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' W19 licensing/default/license.aspx and its handlers W20-W25 through the site. The schemes (ninja_schemes
+''' licensing/default/license.aspx and its handlers through the site. The schemes (ninja_schemes
 ''' rows "lptest_*"), their keys and the phones "LPTEST-*" are written here; the licence (TrialDays 30) is put
 ''' into application state and taken out again at the end of each test.
 ''' </summary>
@@ -61,7 +61,7 @@ Public Class LicensePageTests
     End Function
 
     ''' <summary>
-    ''' W19 and W20: a phone without key sees the new-trial panel (English, German); the trial handler makes a
+    ''' A phone without key sees the new-trial panel (English, German); the trial handler makes a
     ''' 30-day trial key, registers the phone and answers its APR; the page then shows the trial still valid with
     ''' its key for the re-register button, and, once the key has expired, the expired panel with a demo APR.
     ''' </summary>
@@ -101,7 +101,7 @@ Public Class LicensePageTests
         End Try
     End Sub
 
-    ''' <summary>W19: a missing session ID, LICID, an unknown scheme and a scheme without brand are reported, localized.</summary>
+    ''' <summary>A missing session ID, LICID, an unknown scheme and a scheme without brand are reported, localized.</summary>
     <Fact>
     Public Sub QueryStringErrors()
         Assert.Equal("", Run("SetUp"))
@@ -119,7 +119,7 @@ Public Class LicensePageTests
     End Sub
 
     ''' <summary>
-    ''' W21, W19 and W22: a phone registered on a key (customer number typed without 7107-), then again; the
+    ''' A phone registered on a key (customer number typed without 7107-), then again; the
     ''' settings editor shows the counters and the hidden key; the phone unregistered gets a demo APR and frees
     ''' its seat.
     ''' </summary>
@@ -153,7 +153,7 @@ Public Class LicensePageTests
         End Try
     End Sub
 
-    ''' <summary>W21 refuses an unknown key, a wrong customer, a key of another scheme or brand, a bad scheme brand ID and an inactive key.</summary>
+    ''' <summary>The register handler refuses an unknown key, a wrong customer, a key of another scheme or brand, a bad scheme brand ID and an inactive key.</summary>
     <Fact>
     Public Sub RegisterPhoneRefusals()
         Assert.Equal("", Run("SetUp"))
@@ -173,7 +173,7 @@ Public Class LicensePageTests
         End Try
     End Sub
 
-    ''' <summary>W23 gives a registered phone a demo APR and unregisters it; W20 refuses a trial to a phone with a brand licence.</summary>
+    ''' <summary>The demo handler gives a registered phone a demo APR and unregisters it; the trial handler refuses a trial to a phone with a brand licence.</summary>
     <Fact>
     Public Sub DemoAndTrialRefusal()
         Assert.Equal("", Run("SetUp"))
@@ -195,7 +195,7 @@ Public Class LicensePageTests
     End Sub
 
     ''' <summary>
-    ''' W24 and W25: a partner phone gets a new key, and the same key again on its next call; its status on the key
+    ''' A partner phone gets a new key, and the same key again on its next call; its status on the key
     ''' is registered, another phone's not, nor the phone once unregistered; an unknown or inactive key is refused by both.
     ''' </summary>
     <Fact>

@@ -2,7 +2,7 @@ Imports System.Text
 Imports Xunit
 Imports HelpersAutoprov
 
-''' <summary>L1: the parameter lists, through Params, PhoneParams and XmlParams2 as the program calls them.</summary>
+''' <summary>The parameter lists, through Params, PhoneParams and XmlParams2 as the program calls them.</summary>
 Public Class ParamsTests
     Private Const T As String = "Tests.ParamsTests, Tests"
     Private Shared ReadOnly NL As String = Environment.NewLine

@@ -2,8 +2,8 @@ Imports Xunit
 Imports HelpersObnorelPublic
 
 ''' <summary>
-''' W18 requestLicense.aspx with intern requests (Licensing.UseInternRequest): a key requested, updated and
-''' removed through the site, and the errors the page checks; then the same against a remote licence server (W12). The licensing tables come from the schema check
+''' requestLicense.aspx with intern requests (Licensing.UseInternRequest): a key requested, updated and
+''' removed through the site, and the errors the page checks; then the same against a remote licence server (services.aspx?phone_licensing). The licensing tables come from the schema check
 ''' with licensing and intern requests on; the profiles (ninja_schemes rows "rltest_*") are written here.
 ''' </summary>
 Public Class RequestLicenseTests
@@ -37,7 +37,7 @@ Public Class RequestLicenseTests
     End Function
 
     ''' <summary>
-    ''' W18: a test request answers a key and saves nothing; a request answers a key kept with the customer and
+    ''' A test request answers a key and saves nothing; a request answers a key kept with the customer and
     ''' invoice numbers and counter, and is refused when repeated; the key (typed with dashes) updated and removed.
     ''' </summary>
     <Fact>
@@ -122,8 +122,8 @@ Public Class RequestLicenseTests
     End Sub
 
     ''' <summary>
-    ''' W18 against a remote licence server: the page asks another instance's W12 (services.aspx?phone_licensing,
-    ''' reached over HTTP through Licensing.RequestURL, which points at this machine) for the key, keeps the key in
+    ''' Against a remote licence server: the page asks another instance's services.aspx?phone_licensing
+    ''' (reached over HTTP through Licensing.RequestURL, which points at this machine) for the key, keeps the key in
     ''' its own store, and has it updated and removed on both sides. A licence server that answers an HTTP error, or
     ''' none that answers at all, gives error 1500 and changes nothing.
     ''' </summary>

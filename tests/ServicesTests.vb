@@ -3,7 +3,7 @@ Imports Xunit
 Imports HelpersObnorelPublic
 
 ''' <summary>
-''' services.aspx W1-W17 through the site, L7 and L11 (the site answering real HTTP on 127.0.0.1).
+''' services.aspx through the site, the incoming poll and the reload request (the site answering real HTTP on 127.0.0.1).
 ''' Functions run inside a hosted domain take their argument from the environment variable SERVICES_TEST_ARG.
 ''' </summary>
 Public Class ServicesTests
@@ -38,25 +38,25 @@ Public Class ServicesTests
 #Region "Jobs through the site"
 
     <Fact>
-    Public Sub W1_Timestamp()
+    Public Sub Timestamp()
         Dim ts As String = Svc("timestamp").Text
         Assert.InRange(Date.ParseExact(ts, "yyyyMMddHHmmss", Nothing), Now.AddMinutes(-2), Now.AddMinutes(2))
     End Sub
 
     <Fact>
-    Public Sub W2_AppVersion()
+    Public Sub AppVersion()
         Assert.Matches("^v\.\d+\.\d+\.\d+ build \d+ \(\d\d-\d\d-\d{4}\)$", Svc("get_app_version").Text)
     End Sub
 
     <Fact>
-    Public Sub W3_ServerVariables()
+    Public Sub ServerVariables()
         Dim html As String = Svc("server_vars", remote:="127.0.0.7").Text
         Assert.StartsWith("<table>", html)
         Assert.Contains("<tr><td>REMOTE_ADDR</td><td>:</td><td>127.0.0.7</td></tr>", html)
     End Sub
 
     <Fact>
-    Public Sub W4_CheckMasterLicenseSendsTheDataFolderFile()
+    Public Sub CheckMasterLicenseSendsTheDataFolderFile()
         Site()
         Dim xmlFile As String = Path.Combine(SiteHost.RunFolder, "C:\NinjaAutoprovAppData\", "MasterLicenseOnlineCheck.xml")
         File.WriteAllText(xmlFile, "<Check><Master><Key>K1</Key></Master></Check>")
@@ -69,7 +69,7 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub W5_ReloadLicenseReadsTheLicenceAgain()
+    Public Sub ReloadLicenseReadsTheLicenceAgain()
         RunIn("SetLicence", "enabled=1")
         Assert.Equal("True", RunIn("LicensingEnabled"))
         Assert.Equal("1", Svc("reload_license").Text)
@@ -77,9 +77,9 @@ Public Class ServicesTests
         Assert.Equal("False", RunIn("LicensingEnabled"))
     End Sub
 
-    ''' <summary>W6 and W7: the cached profiles and salts are shown, rebuilt on reload, and read from the database with db=1.</summary>
+    ''' <summary>The cached profiles and salts are shown, rebuilt on reload, and read from the database with db=1.</summary>
     <Fact>
-    Public Sub W6_W7_ReloadAndShowProfilesAndSalts()
+    Public Sub ReloadAndShowProfilesAndSalts()
         Dim scheme As String = NewId(), salt As String = "SALT" & NewId()
         Svc("reload_profiles") : Svc("reload_brand_param_salts")
         RunIn("AddScheme", scheme & ";phone;" & salt)
@@ -98,9 +98,9 @@ Public Class ServicesTests
         Assert.Equal(agent, Svc("tmp_get_anything").Text)
     End Sub
 
-    ''' <summary>W8: the dump read back by the import: a deleted row comes back, the rows still there are skipped; both refused outside RequestRemoteIPs.</summary>
+    ''' <summary>The dump read back by the import: a deleted row comes back, the rows still there are skipped; both refused outside RequestRemoteIPs.</summary>
     <Fact>
-    Public Sub W8_DumpReadBackByImport()
+    Public Sub DumpReadBackByImport()
         Dim account As String = NewId()
         RunIn("AddAccount", account)
         Dim dump = Svc("get_dump")
@@ -125,7 +125,7 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub W10_DownloadFile()
+    Public Sub DownloadFile()
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";phone" & scheme & ";")
         RunIn("AddFile", scheme & ";readme.txt;file content")
@@ -134,9 +134,9 @@ Public Class ServicesTests
         Assert.Contains("filename=""readme.txt""", r.Headers)
     End Sub
 
-    ''' <summary>W11: two accounts with their credentials and PC info imported into the group; a malformed or refused import changes nothing; a failed save is answered as an error.</summary>
+    ''' <summary>Two accounts with their credentials and PC info imported into the group; a malformed or refused import changes nothing; a failed save is answered as an error.</summary>
     <Fact>
-    Public Sub W11_ImportAccounts()
+    Public Sub ImportAccounts()
         Dim scheme As String = NewId(), group As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         RunIn("AddGroup", scheme & ";" & group)
@@ -171,9 +171,9 @@ Public Class ServicesTests
         Assert.Contains("<ErrorCode>111</ErrorCode>", failed.Text)
     End Sub
 
-    ''' <summary>W13: a customer key made, listed with the customer's keys, and its counter lowered.</summary>
+    ''' <summary>A customer key made, listed with the customer's keys, and its counter lowered.</summary>
     <Fact>
-    Public Sub W13_ShopCustomerLicenceKeys()
+    Public Sub ShopCustomerLicenceKeys()
         Dim scheme As String = NewId(), customer As String = NewId()
         RunIn("EnsureSchema")
         Dim key As String = RunIn("ShopRequest", String.Format("5;{0};{1};3;", customer, scheme))
@@ -182,9 +182,9 @@ Public Class ServicesTests
         Assert.Equal("2", RunIn("ShopRequest", String.Format("6;{0};{1};1;{2}", customer, scheme, key)))
     End Sub
 
-    ''' <summary>W14: the five licence services with aid, and error 505 for an address outside RequestRemoteIPs.</summary>
+    ''' <summary>The five licence services with aid, and error 505 for an address outside RequestRemoteIPs.</summary>
     <Fact>
-    Public Sub W14_LicenceServices()
+    Public Sub LicenceServices()
         Dim key As String = NewId().Substring(0, 20), aid As String = AutoprovLibs.v1.JugglerLicenser.Formating.FormatCode(key)
         RunIn("EnsureSchema")
         RunIn("AddLicenseKey", key)
@@ -210,7 +210,7 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub W15_UpdatePhoneIdsMd5()
+    Public Sub UpdatePhoneIdsMd5()
         Dim key As String = NewId().Substring(0, 20)
         RunIn("EnsureSchema")
         RunIn("AddLicenseKey", key)
@@ -219,9 +219,9 @@ Public Class ServicesTests
         Assert.Equal("1", RunIn("Count", String.Format("ninja_keys_license_codes_phoneids;PhoneId='{0}-P1' AND MD5='{1}'", key, md5)))
     End Sub
 
-    ''' <summary>W16: the newest setup of the scheme's brand from the software folder; none for a scheme without setups.</summary>
+    ''' <summary>The newest setup of the scheme's brand from the software folder; none for a scheme without setups.</summary>
     <Fact>
-    Public Sub W16_DownloadSoftwarePack()
+    Public Sub DownloadSoftwarePack()
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         RunIn("SetLicence", "brand=7:SvcBrand")
@@ -238,9 +238,9 @@ Public Class ServicesTests
         End Try
     End Sub
 
-    ''' <summary>W17: the phone's branded setup built from the template setup the test makes, with its APR, sent as .exe.</summary>
+    ''' <summary>The phone's branded setup built from the template setup the test makes, with its APR, sent as .exe.</summary>
     <Fact>
-    Public Sub W17_AcsRequestGetsTheBrandedSetup()
+    Public Sub AcsRequestGetsTheBrandedSetup()
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         RunIn("MakeTemplates")
@@ -257,9 +257,9 @@ Public Class ServicesTests
         End Try
     End Sub
 
-    ''' <summary>W17's error answers: empty phone id, unknown phone, service not licensed.</summary>
+    ''' <summary>The ACS request's error answers: empty phone id, unknown phone, service not licensed.</summary>
     <Fact>
-    Public Sub W17_AcsRequestErrors()
+    Public Sub AcsRequestErrors()
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         Dim xml As String = "<root><request_param><name>phone_id</name><value>{0}</value></request_param><ninja_param><name>\x</name><value>1</value></ninja_param></root>"
@@ -268,17 +268,17 @@ Public Class ServicesTests
         Assert.Contains("<ErrorCode>505</ErrorCode>", Svc("validate_acs", Text.Encoding.UTF8.GetBytes(String.Format(xml, scheme))).Text)
     End Sub
 
-    ''' <summary>L7: a poll's LICID and key decrypted with the brand salt of its scheme, the LICID parsed, the profile found.</summary>
+    ''' <summary>A poll's LICID and key decrypted with the brand salt of its scheme, the LICID parsed, the profile found.</summary>
     <Fact>
-    Public Sub L7_IncomingPoll()
+    Public Sub IncomingPoll()
         Dim scheme As String = NewId(), salt As String = "SALT" & NewId()
         RunIn("AddScheme", scheme & ";;" & salt)
         Assert.Equal("ABC-123|ABC|KEY1|" & scheme & "|2", RunIn("Poll", scheme & ";" & salt))
     End Sub
 
-    ''' <summary>L11: ReloadAutoprovAppicationData asks another instance over HTTP to reload; False when none answers.</summary>
+    ''' <summary>ReloadAutoprovAppicationData asks another instance over HTTP to reload; False when none answers.</summary>
     <Fact>
-    Public Sub L11_ReloadAutoprovApplicationData()
+    Public Sub ReloadAutoprovApplicationData()
         Dim scheme As String = NewId()
         RunIn("AddScheme", scheme & ";;")
         Assert.Equal("False", RunIn("ProfileCached", scheme))

@@ -4,7 +4,7 @@ Imports Xunit
 Imports HelpersAutoprov
 
 ''' <summary>
-''' L9 the NinjaTools wrapper, L10 the APR of a branded and a plain scheme, and the phone's setup built
+''' The NinjaTools wrapper, the APR of a branded and a plain scheme, and the phone's setup built
 ''' from a template the test makes (Setup.BuildPhoneSfx), run in the hosted site through SiteHost.Run.
 ''' </summary>
 Public Class SetupTests
@@ -14,13 +14,13 @@ Public Class SetupTests
         Return SiteHost.Site().Run("Tests.SetupTests, Tests", name)
     End Function
 
-    ''' <summary>L9: strings and buffers round-trip; the APR buffer holds the parameters and their count; a missing template gives its error.</summary>
+    ''' <summary>Strings and buffers round-trip; the APR buffer holds the parameters and their count; a missing template gives its error.</summary>
     <Fact>
     Public Sub NinjaToolsEncryptsAndWritesKeyBuffers()
         Assert.Equal("x+y z|True|True|2|\A=new" & vbCrLf & "\B=keep" & vbCrLf & "\C=3|True|True", Run("NinjaTools"))
     End Sub
 
-    ''' <summary>L10: the APR of a branded scheme holds the three layers; a plain one the settings read from the scheme's parameters and the request's.</summary>
+    ''' <summary>The APR of a branded scheme holds the three layers; a plain one the settings read from the scheme's parameters and the request's.</summary>
     <Fact>
     Public Sub GenerateAprForBrandedAndPlainSchemes()
         Assert.Equal("", Run("GenerateApr"))

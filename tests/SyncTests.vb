@@ -6,25 +6,25 @@ Imports HelpersAutoprov
 Imports AutoprovLibs.v2.Structures.Sync
 
 ''' <summary>
-''' L8 with W9: a fallback server's licence sync (dbSync.PhoneLicensing.SyncLicenses) against a primary's
+''' A fallback server's licence sync (dbSync.PhoneLicensing.SyncLicenses) against a primary's
 ''' services.aspx?sync_lic, run in the hosted site through SiteHost.Run. Both sides share the site and its
 ''' database: a small HTTP bridge here plays the primary instance, putting the primary's licence in place and
 ''' handing the POST to the site's page.
 ''' </summary>
 Public Class SyncTests
 
-    Private Const Salt As String = "L8-salt"
+    Private Const Salt As String = "srv-salt"
 
     ''' <summary>
-    ''' A fallback with three primaries: the enabled L8-P answers the licence rows changed since the fallback's time stamp,
-    ''' which are written and the stamp moved on; L8-Q (the page knows only L8-P) refuses; the disabled one is not asked.
+    ''' A fallback with three primaries: the enabled srv-P answers the licence rows changed since the fallback's time stamp,
+    ''' which are written and the stamp moved on; srv-Q (the page knows only srv-P) refuses; the disabled one is not asked.
     ''' </summary>
     <Fact>
     Public Sub FallbackFetchesRowsChangedSinceItsTimeStamp()
-        Assert.Equal("2|L8-P::1,1,1,1,0:True:key-new|L8-Q:Target_server_does_not_match:0,0,0,0,0:False|phone-new", DatabaseTests.Run("SyncOverHttp", "Tests.SyncTests, Tests"))
+        Assert.Equal("2|srv-P::1,1,1,1,0:True:key-new|srv-Q:Target_server_does_not_match:0,0,0,0,0:False|phone-new", DatabaseTests.Run("SyncOverHttp", "Tests.SyncTests, Tests"))
     End Sub
 
-    ''' <summary>W9 refusals: wrong target, requester not the primary's fallback nor in a fallback's primaries, wrong request type, wrong key, empty body.</summary>
+    ''' <summary>The sync service's refusals: wrong target, requester not the primary's fallback nor in a fallback's primaries, wrong request type, wrong key, empty body.</summary>
     <Fact>
     Public Sub SyncRequestsRefused()
         Assert.Equal("Target_server_does_not_match,Request_server_does_not_match|Request_server_does_not_match|Wrong_request_type|Could_not_convert_incoming_data_to_SyncRequest_object|Empty_input_stream_incomming",
@@ -32,7 +32,7 @@ Public Class SyncTests
     End Sub
 
     Private Shared Function PrimaryLic() As XLicense.Lic
-        Dim lic As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Primary, .serverGUID = "L8-P", .fallbackServerGUID = "L8-F", .saltKey = Salt}
+        Dim lic As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Primary, .serverGUID = "srv-P", .fallbackServerGUID = "srv-F", .saltKey = Salt}
         lic.Licensing.Enabled = True
         Return lic
     End Function
@@ -40,11 +40,11 @@ Public Class SyncTests
     Public Shared Function SyncOverHttp() As String
         Dim app = HttpContext.Current.Application
         Dim b As String = HelpersObnorelPublic.Common.NewGUID(28), newer As New Date(2037, 1, 1), older As New Date(2036, 6, 1)
-        Dim fallback As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Fallback, .serverGUID = "L8-F", .saltKey = Salt}
+        Dim fallback As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Fallback, .serverGUID = "srv-F", .saltKey = Salt}
         Dim url As String = SiteHost.FreeUrl()
-        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "L8-P", .AutoprovURL = url})
-        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "L8-Q", .AutoprovURL = url})
-        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = False, .ServerGUID = "L8-R", .AutoprovURL = url})
+        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "srv-P", .AutoprovURL = url})
+        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "srv-Q", .AutoprovURL = url})
+        fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = False, .ServerGUID = "srv-R", .AutoprovURL = url})
 
         Dim config = AutoprovLibs.v2.Config.GetConfig(True)
         Dim phoneSync = config.ServerSyncs.Find(Function(x) x.Type = AutoprovLibs.v2.Structures.Config.SyncType.PhoneLicenses)
@@ -64,7 +64,7 @@ Public Class SyncTests
             AutoprovLibs.v2.Config.SaveConfig(config)
 
             ' The bridge: each POST goes to the site's services.aspx?sync_lic under the primary's licence; once the page
-            ' has answered the first one (to L8-P), the code it sent is taken out, as they live on the primary, so the fallback must write them back.
+            ' has answered the first one (to srv-P), the code it sent is taken out, as they live on the primary, so the fallback must write them back.
             listener = SiteHost.Serve(url, Function(page, query, body)
                                                app("Application_License") = PrimaryLic()
                                                Dim answer = New SiteHost().Request(page, query, body, "application/octet-stream")
@@ -108,14 +108,14 @@ Public Class SyncTests
         Dim req = Function(requester As String, target As String) New SyncRequest With {.RequestType = HelpersAutoprov.Enums.Sync.RequestType.SendLicensesSyncRequest, .TimeStamp = New Date(2000, 1, 1), .RequestServer = requester, .TargetServer = target}
         Dim errors = Function(r As SyncResponse) String.Join(",", r.Errors.Select(Function(e) e.Type.ToString()))
         Try
-            Dim fallback As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Fallback, .serverGUID = "L8-F", .saltKey = Salt}
-            fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "L8-P"})
-            Dim wrongType = req("L8-F", "L8-P")
+            Dim fallback As New XLicense.Lic With {.serverType = XLicense.Enums.ServerType.Fallback, .serverGUID = "srv-F", .saltKey = Salt}
+            fallback.PrimaryServers.Add(New XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "srv-P"})
+            Dim wrongType = req("srv-F", "srv-P")
             wrongType.RequestType = HelpersAutoprov.Enums.Sync.RequestType.ReceiveLicensesSyncRequest
-            Return String.Join("|", errors(post(PrimaryLic(), req("L8-X", "L8-X"), Salt)),
-                               errors(post(fallback, req("L8-X", "L8-F"), Salt)),
+            Return String.Join("|", errors(post(PrimaryLic(), req("srv-X", "srv-X"), Salt)),
+                               errors(post(fallback, req("srv-X", "srv-F"), Salt)),
                                errors(post(PrimaryLic(), wrongType, Salt)),
-                               errors(post(PrimaryLic(), req("L8-F", "L8-P"), "other-salt")),
+                               errors(post(PrimaryLic(), req("srv-F", "srv-P"), "other-salt")),
                                errors(post(PrimaryLic(), Nothing, Salt)))
         Finally
             app("Application_License") = New XLicense.Lic()
