@@ -8,14 +8,14 @@ Public Class Application
     ''' </summary>
     Public Shared Sub SetDbConnectionsII(forceReset As Boolean)
         Try
-            Dim App___ As System.Web.HttpApplicationState = HttpContext.Current.Application
-            If App___.Item("AppDbConnections") Is Nothing Or forceReset Then
+            Dim appState As System.Web.HttpApplicationState = HttpContext.Current.Application
+            If appState.Item("AppDbConnections") Is Nothing Or forceReset Then
                 ' The list is built before the lock is taken, so the lock covers only the Set.
                 Dim oDbConnections As List(Of HelpersObnorelPublic.SQL2.DB_Connection) = AutoprovLibs.v2.Config.GenericConverters.ConvertDbConnections(forceReset)
 
-                App___.Lock()
-                App___.Set("AppDbConnections", oDbConnections)
-                App___.UnLock()
+                appState.Lock()
+                appState.Set("AppDbConnections", oDbConnections)
+                appState.UnLock()
             End If
         Catch ex As Exception
         End Try
@@ -52,19 +52,19 @@ Public Class Application
 
     Public Shared Sub SetApplicationGlobalVariable(varName As String, reloadValue As Boolean)
 
-        Dim app_object As System.Web.HttpApplicationState = HttpContext.Current.Application
+        Dim appState As System.Web.HttpApplicationState = HttpContext.Current.Application
         Try
             ' Cached poll data counts as missing if it has fewer than six tables or any table with
             ' no columns. It is then rebuilt below.
             If varName = "Application_PollData" Then
-                If Not app_object(varName) Is Nothing AndAlso TypeOf app_object(varName) Is DataSet Then
-                    Dim dsValue As DataSet = app_object(varName)
+                If Not appState(varName) Is Nothing AndAlso TypeOf appState(varName) Is DataSet Then
+                    Dim dsValue As DataSet = appState(varName)
                     If dsValue.Tables.Count < 6 Then
-                        app_object(varName) = Nothing
+                        appState(varName) = Nothing
                     Else
                         For Each tblcheck As DataTable In dsValue.Tables
                             If tblcheck.Columns.Count = 0 Then
-                                app_object(varName) = Nothing
+                                appState(varName) = Nothing
                                 Exit For
                             End If
                         Next
@@ -73,13 +73,13 @@ Public Class Application
             End If
 
             ' reloadValue True rebuilds the value even when one is already stored.
-            If app_object(varName) Is Nothing Or reloadValue = True Then
+            If appState(varName) Is Nothing Or reloadValue = True Then
 
                 Dim newValue As Object = Nothing
 
                 ' The lock is held while the new value is built, including the database queries.
                 ' Other writers to application state wait until it is released.
-                app_object.Lock()
+                appState.Lock()
 
                 Select Case varName
                     Case "Application_NinjaToolsHelper"
@@ -105,13 +105,13 @@ Public Class Application
                 End Select
 
                 ' A name not listed in the Select stores Nothing.
-                app_object(varName) = newValue
+                appState(varName) = newValue
 
-                app_object.UnLock()
+                appState.UnLock()
             End If
         Catch ex As Exception
             Log.WriteLog("SetApplicationGlobalVariable", String.Format("Application({0}). Error: {1}", varName, ex.Message))
-            app_object.UnLock()
+            appState.UnLock()
         End Try
 
 

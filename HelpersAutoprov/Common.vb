@@ -27,13 +27,13 @@ Public Class Common
     ''' cut after the first case-insensitive "NinjaAutoprov", so "/NinjaAutoprovEditor/p.aspx"
     ''' becomes "/NinjaAutoprov".
     ''' </summary>
-    Public Shared Function GetAutoprovURL(sender As GetAutoprovUrlCaller) As String
+    Public Shared Function GetAutoprovURL(caller As GetAutoprovUrlCaller) As String
         Dim request As HttpRequest = HttpContext.Current.Request
         Dim host As String = request.ServerVariables("LOCAL_ADDR")
         Dim application As String = request.ServerVariables("URL")
-        If sender = GetAutoprovUrlCaller.NinjaAutoprov Then
+        If caller = GetAutoprovUrlCaller.NinjaAutoprov Then
             application = application.Substring(0, application.LastIndexOf("/"))
-        ElseIf sender = GetAutoprovUrlCaller.NinjaAutoprovEditor Then
+        ElseIf caller = GetAutoprovUrlCaller.NinjaAutoprovEditor Then
             application = application.Substring(0, application.ToLower.IndexOf("NinjaAutoprov".ToLower) + "NinjaAutoprov".Length)
         End If
 
@@ -66,8 +66,8 @@ Public Class Common
     End Function
 
     Public Shared Function IsMelvaRexSuperAdmin(ByVal customerGUID As String, ByVal agentType As HelpersObnorelPublic.Enums.AgentType) As Boolean
-        ' Compares the enum's underlying numeric value with 2.
-        Return (agentType < 2 And IsMelvaRex(customerGUID))
+        ' Below Agent: SuperAdmin or Admin.
+        Return (agentType < HelpersObnorelPublic.Enums.AgentType.Agent And IsMelvaRex(customerGUID))
     End Function
 
 End Class

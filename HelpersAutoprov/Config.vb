@@ -69,7 +69,7 @@ Public Class Config
         ' that folder is passed to XML.SetNodeValue for the software_folder_path field of
         ' system.config.
         If softwareFolderPath = "" Then
-            softwareFolderPath = "C:\NinjaAutoprovAppData\Setups\"
+            softwareFolderPath = AutoprovConsts.WebConfig.DEFAULT_SOFTWARE_FOLDER_PATH
             Dim sysConfigPath As String = Path.Combine("C:\NinjaAutoprovAppData\", "system.config")
             HelpersObnorelPublic.XML.SetNodeValue(sysConfigPath, "field[id=""software_folder_path""]", softwareFolderPath)
         End If
@@ -84,16 +84,16 @@ Public Class Config
     Public Shared Function ReadAppConfiguration(ByRef ds As DataSet) As Boolean
         Dim success As Boolean = True
         ds = New DataSet("NinjaAutoprov")
-        Dim appDataPath As String = Path.Combine("C:\NinjaAutoprovAppData\", "system.config")
-        Dim fileInfo As New IO.FileInfo(appDataPath)
+        Dim sysConfigPath As String = Path.Combine("C:\NinjaAutoprovAppData\", "system.config")
+        Dim fileInfo As New IO.FileInfo(sysConfigPath)
         If fileInfo.Exists = False Then
             CheckFieldRows(ds)
-            ds.WriteXml(appDataPath)
+            ds.WriteXml(sysConfigPath)
         End If
         Try
             ' System_GetFilePath leaves this drive-letter path unchanged, so the file read is the
             ' same one written above.
-            ds.ReadXml(New StringReader(File.ReadAllText(Common.System_GetFilePath(appDataPath))))
+            ds.ReadXml(New StringReader(File.ReadAllText(Common.System_GetFilePath(sysConfigPath))))
         Catch
             success = False
         End Try

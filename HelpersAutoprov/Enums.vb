@@ -30,7 +30,7 @@ Public Class Enums
     Public Enum ResponseStatus
         'ErrorCode as fallback
         NotSet = 0
-        'OK from Service/Poll/Register
+        'an exception caught while serving the request
         TryCatch = 1001
 
         '1xxx

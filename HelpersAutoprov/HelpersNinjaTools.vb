@@ -6,7 +6,7 @@ Public Class HelpersNinjaTools
     ''' Reuses the COM object cached in application state, or creates and caches one. Errors reading
     ''' or writing application state are ignored, so an instance is still returned.
     ''' </summary>
-    Private Shared Function GetNinjaToolsFromSession() As NinjaComTools
+    Private Shared Function GetNinjaToolsFromApplication() As NinjaComTools
         Dim Out As NinjaComTools = Nothing
 
         Try
@@ -30,35 +30,35 @@ Public Class HelpersNinjaTools
     End Function
 
     Public Shared Function EncryptString(PlainStr As String, SaltKey As String) As String
-        Dim NinjaTools As NinjaTools.NinjaComTools = GetNinjaToolsFromSession()
+        Dim tools As NinjaTools.NinjaComTools = GetNinjaToolsFromApplication()
 
-        Return NinjaTools.EncryptString(PlainStr, SaltKey)
+        Return tools.EncryptString(PlainStr, SaltKey)
 
     End Function
 
     Public Shared Function DecryptString(EncryptedStr As String, SaltKey As String) As String
-        Dim NinjaTools As NinjaTools.NinjaComTools = GetNinjaToolsFromSession()
+        Dim tools As NinjaTools.NinjaComTools = GetNinjaToolsFromApplication()
 
-        Return NinjaTools.DecryptString(EncryptedStr, SaltKey)
+        Return tools.DecryptString(EncryptedStr, SaltKey)
 
     End Function
 
     Public Shared Function EncryptBuffer(inBuff() As Byte, salt As String, cryptType As NinjaTools.BufferCryptType) As Byte()
-        Dim NinjaTools As NinjaTools.NinjaComTools = GetNinjaToolsFromSession()
+        Dim tools As NinjaTools.NinjaComTools = GetNinjaToolsFromApplication()
         ' The output array is the same length as the input, so the component must write exactly
         ' that many bytes.
         Dim outBuff(inBuff.Length - 1) As Byte
 
-        Dim success = NinjaTools.EncryptBuffer(inBuff, outBuff, salt, cryptType)
+        Dim success = tools.EncryptBuffer(inBuff, outBuff, salt, cryptType)
 
         Return outBuff
     End Function
 
     Public Shared Function DecryptBuffer(inBuff() As Byte, salt As String, cryptType As NinjaTools.BufferCryptType) As Byte()
-        Dim NinjaTools As NinjaTools.NinjaComTools = GetNinjaToolsFromSession()
+        Dim tools As NinjaTools.NinjaComTools = GetNinjaToolsFromApplication()
         Dim outBuff(inBuff.Length - 1) As Byte
 
-        Dim success = NinjaTools.DecryptBuffer(inBuff, outBuff, salt, cryptType)
+        Dim success = tools.DecryptBuffer(inBuff, outBuff, salt, cryptType)
         If Not success Then Return Nothing
 
         Return outBuff
@@ -69,11 +69,11 @@ Public Class HelpersNinjaTools
     ''' Nothing. paramsWritten is set by the component.
     ''' </summary>
     Public Shared Function GenerateKeyBuffer(ByRef err As String, ByRef paramsWritten As Integer, TemplateFileName As String, AllParams As String, Optional salt As String = "") As Byte()
-        Dim NinjaTools As NinjaTools.NinjaComTools = GetNinjaToolsFromSession()
+        Dim tools As NinjaTools.NinjaComTools = GetNinjaToolsFromApplication()
         Dim outBuff() As Byte
 
         Try
-            Dim out = DirectCast(NinjaTools, NinjaTools.INinjaComTools).CreateBufferBase64(TemplateFileName, AllParams, paramsWritten, salt)
+            Dim out = DirectCast(tools, NinjaTools.INinjaComTools).CreateBufferBase64(TemplateFileName, AllParams, paramsWritten, salt)
             ' The component returns Base64 text, and invalid Base64 also ends in the catch.
             outBuff = System.Convert.FromBase64String(out)
         Catch ex As Exception

@@ -19,11 +19,11 @@ Public Class Installer
 
                     ' Create the application pool entry in the metabase
                     Dim dsEntry As DirectoryEntry
-                    Dim dsVDirEntry As DirectoryEntry
+                    Dim dsPoolEntry As DirectoryEntry
                     dsEntry = New DirectoryEntry(strMetabasePath)
-                    dsVDirEntry = dsEntry.Children.Add(strAppPoolName, "IIsApplicationPool")
+                    dsPoolEntry = dsEntry.Children.Add(strAppPoolName, "IIsApplicationPool")
                     ' The new pool entry is only written to the metabase by this commit.
-                    dsVDirEntry.CommitChanges()
+                    dsPoolEntry.CommitChanges()
 
                 End If
 
@@ -51,7 +51,7 @@ Public Class Installer
             dsEntry = New DirectoryEntry(strMetabasePath)
 
             Dim strEntryClassName As String
-            strEntryClassName = dsEntry.SchemaClassName.ToString()
+            strEntryClassName = dsEntry.SchemaClassName
 
             If strEntryClassName.EndsWith("VirtualDir") Then
 

@@ -264,8 +264,8 @@ Partial Public Class Queries
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CntTables", FieldType.Integer, "", False, False))
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CntRows", FieldType.Integer, "", False, False))
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CntErrors", FieldType.Integer, "", False, False))
-                    ' This table has no RoboTimeStamp column, unlike the other tables in this
-                    ' file; CreatedDate is its only date.
+                    ' This table has no RoboTimeStamp column, unlike the other SQLite tables in
+                    ' this file; CreatedDate is its only date.
                     .Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", FieldType.DateTime, HelpersObnorelPublic.Common.OleDbDate(, True), False, False))
                 End With
                 HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_autobackup), FieldsDeclaration)

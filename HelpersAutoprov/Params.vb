@@ -15,7 +15,7 @@ Public Class Params
 
 #Region "Get"
     ''' <summary>
-    ''' Editor params take priority and params overwrite matching names in them. errorParams are
+    ''' Editor params are the base, and params overwrite matching names in them. errorParams are
     ''' used only when both are empty. Empty input ends as "".
     ''' </summary>
     Public Shared Function getParams(ByVal editorParams As String, ByVal params As String, ByVal errorParams As String) As String
@@ -111,12 +111,12 @@ Public Class Params
 
         Dim paramEdited As Boolean = False
 
-        Dim tmp As String = params.ToString()
+        Dim oldParams As String = params.ToString()
         params = New StringBuilder
 
         ' Entries dropped by GetParamsArray, those without "=" or starting with ";", are lost from
         ' params. params is replaced by a new StringBuilder rather than edited.
-        For Each _p As STRUCT_PARAM In GetParamsArray(tmp, paramSeparator)
+        For Each _p As STRUCT_PARAM In GetParamsArray(oldParams, paramSeparator)
             ' Unlike GetParamValue, this comparison is case-sensitive, so "\a" does not match
             ' "\A".
             If _p.paramName = paramName Then
@@ -203,7 +203,7 @@ Public Class Params
         Dim origSkipList As String = ""
         Dim newSkipList As String = ""
 
-        Dim tmpOrigParams As New ArrayList
+        Dim mergedParams As New ArrayList
         Dim origParamsArr As ArrayList = GetParamsArray(origParams, "|")
         Dim newParamsArr As ArrayList = GetParamsArray(newParams, "|")
 
@@ -211,25 +211,23 @@ Public Class Params
             If _nP.paramName = "\SkipList" Then
                 newSkipList = _nP.paramValue
             Else
-                tmpOrigParams.Add(_nP)
+                mergedParams.Add(_nP)
             End If
         Next
 
-        Dim checkParam As STRUCT_PARAM
         Dim _edited As Boolean
         For Each _oP As STRUCT_PARAM In origParamsArr
-            checkParam = _oP
             _edited = False
 
             If _oP.paramName = "\SkipList" Then
                 origSkipList = _oP.paramValue
             Else
-                For Each _nP As STRUCT_PARAM In tmpOrigParams
-                    If checkParam.paramName = _nP.paramName Then
+                For Each _nP As STRUCT_PARAM In mergedParams
+                    If _oP.paramName = _nP.paramName Then
                         _edited = True
                     End If
                 Next
-                If _edited = False Then tmpOrigParams.Add(_oP)
+                If _edited = False Then mergedParams.Add(_oP)
             End If
         Next
 
@@ -237,13 +235,11 @@ Public Class Params
 
         ' The skip list entry is written only when at least one side had one.
         If Not origSkipList = "" Or Not newSkipList = "" Then
-            Dim sk As String = ConcatSkipList(origSkipList, newSkipList)
-            params.AppendFormat("{0}{1}", sk, "|")
+            params.AppendFormat("{0}{1}", ConcatSkipList(origSkipList, newSkipList), "|")
         End If
 
-        For Each _p As STRUCT_PARAM In tmpOrigParams
-            Dim par As STRUCT_PARAM = _p
-            params.AppendFormat("{0}={1}{2}", par.paramName, par.paramValue, "|")
+        For Each _p As STRUCT_PARAM In mergedParams
+            params.AppendFormat("{0}={1}{2}", _p.paramName, _p.paramValue, "|")
         Next
 
         Return params.ToString()
@@ -327,8 +323,7 @@ Public Class Params
                 Dim newParams As New StringBuilder
                 If paramsToMove.Count > 0 Then
                     For Each _p As STRUCT_PARAM In xmlParams
-                        Dim par As STRUCT_PARAM = _p
-                        If paramsToMove.Contains(par.paramName) Then newParams.AppendFormat("{0}={1}{2}", par.paramName, par.paramValue, "|")
+                        If paramsToMove.Contains(_p.paramName) Then newParams.AppendFormat("{0}={1}{2}", _p.paramName, _p.paramValue, "|")
                     Next
                 End If
 
@@ -386,8 +381,7 @@ Public Class Params
 
                     Dim newParams As New StringBuilder
                     For Each _p As STRUCT_PARAM In xmlParams
-                        Dim par As STRUCT_PARAM = _p
-                        If paramsToMove.Contains(par.paramName) Then newParams.AppendFormat("{0}={1}{2}", par.paramName, par.paramValue, "|")
+                        If paramsToMove.Contains(_p.paramName) Then newParams.AppendFormat("{0}={1}{2}", _p.paramName, _p.paramValue, "|")
                     Next
 
                     Dim tmp As String = String.Format("{0}{1}", filteredSkipList, newParams)
@@ -463,18 +457,18 @@ Public Class Params
         Dim types() As String = New String() {XmlParams.XmlParamsTypes.PARAM_BOOL, XmlParams.XmlParamsTypes.PARAM_SELECT, XmlParams.XmlParamsTypes.PARAM_TEXT, XmlParams.XmlParamsTypes.PARAM_NUMERIC, XmlParams.XmlParamsTypes.PARAM_PASSWORD}
         ' The five type values fill {0} to {4} because the string array is passed as the format
         ' argument array.
-        Dim xpmPClause As String = String.Format("type={0} OR type={1} OR type={2} OR type={3} OR type={4}", types)
-        Dim xpmLClause As String = String.Format("type={0}", XmlParams.XmlParamsTypes.LINK_NEW_GROUP)
-        Dim hideIfNotSet As Boolean = False
+        Dim paramTypesFilter As String = String.Format("type={0} OR type={1} OR type={2} OR type={3} OR type={4}", types)
+        Dim linkTypeFilter As String = String.Format("type={0}", XmlParams.XmlParamsTypes.LINK_NEW_GROUP)
+        Dim createXmlIfNotFound As Boolean = False
         Dim outError As String = ""
-        Dim xmlGroups As DataTable = XmlParams.getGroups(hideIfNotSet, outError)
+        Dim xmlGroups As DataTable = XmlParams.getGroups(createXmlIfNotFound, outError)
         If xmlGroups IsNot Nothing Then
             ' Only enabled groups contribute. Link rows give the name before "=" and use their
             ' display text as the value.
             For Each dr As DataRow In xmlGroups.Select("enabled=1")
                 Dim groupParams As DataTable = XmlParams.getGroupParams(CStr(dr("groupId")))
 
-                For Each xP As DataRow In groupParams.Select(xpmPClause)
+                For Each xP As DataRow In groupParams.Select(paramTypesFilter)
                     Dim paramTmp As String = CStr(xP("value"))
 
                     If paramTmp > "" AndAlso paramTmp.IndexOf("=") > -1 Then
@@ -485,7 +479,7 @@ Public Class Params
                     End If
                 Next
 
-                For Each xP As DataRow In groupParams.Select(xpmLClause)
+                For Each xP As DataRow In groupParams.Select(linkTypeFilter)
                     Dim paramTmp As String = CStr(xP("value"))
                     Dim paramTmpDesc As String = CStr(xP("xwcg_param_Text"))
 

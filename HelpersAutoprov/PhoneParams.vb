@@ -48,9 +48,7 @@ Public Class PhoneParams
     End Class
 
     Public Shared Function GetDbAprParams(params01 As String, params02 As String, params03 As String) As List(Of AprParam)
-        Dim aprparams As List(Of AprParam) = MergeParams(params01, params02, params03)
-
-        Return aprparams
+        Return MergeParams(params01, params02, params03)
     End Function
 
     Public Shared Function GetDbAprParams(drParams01 As DataRow, drParams02 As DataRow, drParams03 As DataRow) As List(Of AprParam)
@@ -63,9 +61,7 @@ Public Class PhoneParams
         If Not drParams02 Is Nothing Then params02 = drParams02.Item("params")
         If Not drParams03 Is Nothing Then params03 = drParams03.Item("params")
 
-        Dim aprparams As List(Of AprParam) = MergeParams(params01, params02, params03)
-
-        Return aprparams
+        Return MergeParams(params01, params02, params03)
     End Function
 
     ''' <summary>
@@ -116,14 +112,14 @@ Public Class PhoneParams
             Dim prmvalue As String
             prmvalue = aprp.Value
 
-            Dim aprp__ As AprParam
-            aprp__ = GetAprParam(aprParams03, aprp.Name)
+            Dim overrideParam As AprParam
+            overrideParam = GetAprParam(aprParams03, aprp.Name)
 
-            If aprp__ Is Nothing Then
-                aprp__ = GetAprParam(aprParams02, aprp.Name)
-                If Not aprp__ Is Nothing Then prmvalue = aprp__.Value
+            If overrideParam Is Nothing Then
+                overrideParam = GetAprParam(aprParams02, aprp.Name)
+                If Not overrideParam Is Nothing Then prmvalue = overrideParam.Value
             Else
-                prmvalue = aprp__.Value
+                prmvalue = overrideParam.Value
             End If
 
             mergedAprParams.Add(New AprParam(aprp.Name, prmvalue))
@@ -177,17 +173,17 @@ Public Class PhoneParams
     ''' Updates the first case-insensitive match in place. Otherwise it appends a new entry.
     ''' </summary>
     Public Shared Sub SetAprParamValue(ByRef aprParams As List(Of AprParam), paramName As String, paramValue As String)
-        Dim newValue As Boolean = False
+        Dim found As Boolean = False
 
         For Each ap As AprParam In aprParams
             If ap.Name > "" AndAlso ap.Name.ToLower = paramName.ToLower Then
                 ap.Value = paramValue
-                newValue = True
+                found = True
                 Exit For
             End If
         Next
 
-        If Not newValue Then aprParams.Add(New AprParam(paramName, paramValue))
+        If Not found Then aprParams.Add(New AprParam(paramName, paramValue))
 
     End Sub
 

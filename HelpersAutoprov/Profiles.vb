@@ -21,8 +21,8 @@ Public Class Profiles
             Dim numParams As String = ""
 
             'defining filters for name and num params, default and phpminor params for the profile
-            Dim NameParamsFilter As String = String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drScheme("GUID"), 9)
-            Dim NumParamsFilter As String = String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drScheme("GUID"), 0)
+            Dim NameParamsFilter As String = String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drScheme("GUID"), CInt(AutoprovConsts.ParamsTypes.NinjaWizard_GUI))
+            Dim NumParamsFilter As String = String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", drScheme("GUID"), CInt(AutoprovConsts.ParamsTypes.General))
 
             Dim drNameParams As DataRow() = dtParams.Select(NameParamsFilter)
             Dim drNumParams As DataRow() = dtParams.Select(NumParamsFilter)

@@ -152,8 +152,8 @@ Partial Public Class Queries
 
                 fields.Add(New TableField("GUID", FieldType.String, "", False, "", True)) ' PrimaryKey
                 fields.Add(New TableField("SchemeGUID", FieldType.String, "", False)) ' ForeignKey
-                ' Unlike the other MySQL tables, the error log has no CustomerGUID. Its ForeignKey
-                ' notes sit on CustomerNumber and LicenseKey, which are plain String columns.
+                ' Unlike the request tables above, the error log has no CustomerGUID. Its other
+                ' ForeignKey notes sit on CustomerNumber and LicenseKey, which are plain String columns.
                 fields.Add(New TableField("CustomerNumber", FieldType.String, "", False)) ' ForeignKey
                 fields.Add(New TableField("LicenseKey", FieldType.String, "", False)) ' ForeignKey
                 fields.Add(New TableField("PhoneId", FieldType.VarCharValue, "", False))
@@ -218,7 +218,7 @@ Partial Public Class Queries
                 ' and accounts carry the same pair.
                 fields.Add(New TableField("Deleted", FieldType.OLEBoolean, "0", False))
                 ' Here RoboTimeStamp is an OLEDateTime with the fourth argument False, while the
-                ' MySQL tables use TimeStampValue with True. The two engines take different field
+                ' MySQL tables above use TimeStampValue with True. The two engines take different field
                 ' types for the same column name.
                 fields.Add(New TableField("RoboTimeStamp", FieldType.OLEDateTime, "", False))
 

@@ -220,8 +220,8 @@ Partial Public Class Queries
 			End Sub
 
 			''' <summary>
-			''' Describes the message window settings table. Apart from poll_requests, it is the
-			''' only table here without a RoboTimeStamp column, and it has no Deleted column.
+			''' Describes the message window settings table. Like poll_requests and autobackup, it
+			''' has no RoboTimeStamp column, and it has no Deleted column.
 			''' </summary>
 			Private Shared Sub message_editor()
 				Dim fields As New ArrayList()

@@ -8,33 +8,33 @@ Partial Public Class Queries
             ''' table to it.
             ''' </summary>
             Private Shared Sub [schemes]()
-                Dim table As New ArrayList
+                Dim fields As New ArrayList
 
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("GUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", True, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Description", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("active", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("isBrand", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("fetchUrlSequence", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("phoneId", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("disablePoll", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("GUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", True, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Description", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("active", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("isBrand", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("fetchUrlSequence", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("phoneId", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("disablePoll", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
                 ' Every other integer flag defaults to 0; pollTimer alone defaults to 10.
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("pollTimer", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "10", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("priorPoll", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("pollIndex", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("brandId", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("ACSActive", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("ACSServer", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("maxLicences", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("pollTimer", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "10", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("priorPoll", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("pollIndex", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("brandId", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("ACSActive", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("ACSServer", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("maxLicences", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
                 ' validUntil defaults to Date.MinValue, the earliest date the type can hold.
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("validUntil", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, HelpersObnorelPublic.Common.OleDbDate(Date.MinValue, True), False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceDisplayName", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceUsername", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceAuthUsername", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forcePassword", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Deleted", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("validUntil", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, HelpersObnorelPublic.Common.OleDbDate(Date.MinValue, True), False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceDisplayName", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceUsername", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forceAuthUsername", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("forcePassword", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("Deleted", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.integer, "0", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
 
-                HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes), table)
+                HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes), fields)
             End Sub
 
             ''' <summary>
@@ -42,17 +42,17 @@ Partial Public Class Queries
             ''' SQL on which table.
             ''' </summary>
             Private Shared Sub [db_logs]()
-                Dim table As New ArrayList
+                Dim fields As New ArrayList
 
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("GUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", True, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("agentGUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("callerFunction", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("dbTable", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("sqlQuery", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
-                table.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("GUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", True, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("agentGUID", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("callerFunction", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("dbTable", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("sqlQuery", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.text, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("CreatedDate", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
+                fields.Add(New HelpersObnorelPublic.SQL2.SQLite.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.SQLite.CheckDB.FieldType.datetime, "", False, False))
 
-                HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_db_logs), table)
+                HelpersObnorelPublic.SQL2.CheckDBTable(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_db_logs), fields)
             End Sub
         End Class
     End Class
@@ -211,7 +211,7 @@ Partial Public Class Queries
             query.AppendFormat("SELECT SCH.GUID, PAR.params FROM {0} AS SCH, {1} AS PAR", dbTables.Schemes, dbTables.Params)
             query.Append(" WHERE SCH.GUID=PAR.SchemeGUID")
             query.Append(" AND SCH.IsBrand=1")
-            query.AppendFormat(" AND PAR.paramsType={0}", 9)
+            query.AppendFormat(" AND PAR.paramsType={0}", CInt(AutoprovConsts.ParamsTypes.NinjaWizard_GUI))
             ' Each backslash becomes four: MySQL string-literal parsing halves them to two, and
             ' LIKE reads two as one literal backslash, so "\WebApp\ParamSalt" is sent as
             ' "\\\\WebApp\\\\ParamSalt" and matches the plain key inside params.
@@ -221,7 +221,7 @@ Partial Public Class Queries
                 ' The LIKE above is only a coarse pre-filter on the raw text; the exact salt value
                 ' is read from the cleaned params here.
                 Dim cleanParams As String = Params.GetCleanParams(row("params"), False)
-                Dim paramSalt As String = Params.GetParamValue(cleanParams, String.Format("\WebApp\ParamSalt", 0), Params.paramsListDelimiter.ParamsSeparator)
+                Dim paramSalt As String = Params.GetParamValue(cleanParams, "\WebApp\ParamSalt", Params.paramsListDelimiter.ParamsSeparator)
                 ' VB compares Nothing as an empty string, so brands whose salt is missing or empty
                 ' are both left out of the list.
                 If paramSalt > "" Then output.Add(New AutoprovLibs.v2.Structures.BrandParamSalt(CStr(row("GUID")), paramSalt))

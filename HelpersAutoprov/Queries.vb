@@ -50,9 +50,9 @@ Partial Public Class Queries
 
     Private Shared Sub CheckBasicConfiguration()
       'Check the tables scheme | params | messages
-      Dim constellation() As AutoprovConsts.dbTables = {AutoprovConsts.dbTables.ninja_schemes, AutoprovConsts.dbTables.ninja_params, AutoprovConsts.dbTables.ninja_messages}
+      Dim baseConfigurationTables() As AutoprovConsts.dbTables = {AutoprovConsts.dbTables.ninja_schemes, AutoprovConsts.dbTables.ninja_params, AutoprovConsts.dbTables.ninja_messages}
       Dim totalRows As Integer = 0
-      For Each table As AutoprovConsts.dbTables In constellation
+      For Each table As AutoprovConsts.dbTables In baseConfigurationTables
         totalRows += SQL2.SELECT_COUNT_FROM_TABLE(DB.GetTableName(table), "")
       Next
       ' The bundled base configuration is considered only when schemes, params and messages are
@@ -79,8 +79,8 @@ Partial Public Class Queries
     ''' </summary>
     Private Shared Function UpdateAccountCredentials() As Boolean
       Dim res As Boolean = False
-      Dim ninjaAccountsTableName As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
-      Dim ninjaAccountCredentialsTableName As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials))
+      Dim ninjaAccountsTableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+      Dim ninjaAccountCredentialsTableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
       Dim dt_accounts As DataTable = SQL2.SELECT_FROM_TABLE(ninjaAccountsTableName, "", "")
       Dim dt_credentials As DataTable = SQL2.SELECT_FROM_TABLE(ninjaAccountCredentialsTableName, "", "")

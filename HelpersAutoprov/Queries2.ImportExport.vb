@@ -58,7 +58,7 @@ Partial Public Class Queries2
         ''' <summary>
         ''' The group's accounts are marked Deleted.
         ''' </summary>
-        Public Shared Sub RemoveExstingAccounts(groupGUID As String)
+        Public Shared Sub RemoveExistingAccounts(groupGUID As String)
             Dim params As New Dictionary(Of String, Object) From {{"@groupGUID", groupGUID}}
             HelpersObnorelPublic.SQL2.ExecuteCommand(String.Format("UPDATE {0} SET Deleted=1 WHERE GroupGUID=@groupGUID", HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)), params)
         End Sub

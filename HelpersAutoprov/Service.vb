@@ -24,12 +24,12 @@ Public Class Service
     ''' </summary>
     Shared Function GetServiceType() As Services.Service
         Dim rc As Services.Service = Services.Service.NotSet
-        Dim shm_qs As String = ""
+        Dim query As String = ""
         ' Outside a request HttpContext.Current is Nothing, so the exception is swallowed and the
         ' result stays NotSet.
         Try
             With HttpContext.Current.Request
-                shm_qs = .Url.Query
+                query = .Url.Query
             End With
 
         Catch ex1 As Exception
@@ -37,9 +37,9 @@ Public Class Service
         End Try
         ' Url.Query is either empty or begins with "?", so only the leading "?" has to be
         ' stripped.
-        If shm_qs > "" AndAlso shm_qs.StartsWith("?") Then
-            shm_qs = shm_qs.Substring(1)
-            Dim qry() As String = Split(shm_qs, "&")
+        If query > "" AndAlso query.StartsWith("?") Then
+            query = query.Substring(1)
+            Dim qry() As String = Split(query, "&")
             ' An empty first item, as in "?&x", leaves the result NotSet instead of falling
             ' through to the software pack.
             If qry.Length > 0 AndAlso qry(0) > "" Then

@@ -70,13 +70,13 @@ Public Class SoftwareNEW
         Return versionInfo.FileMajorPart * 1000000 + versionInfo.FileMinorPart * 1000 + versionInfo.FileBuildPart
     End Function
     Public Shared Function SoftwareVersionToInteger(ByVal version As String) As Integer
-        Dim verindex As String() = Split(version, ".")
+        Dim versionParts As String() = Split(version, ".")
         Dim concatVer As Integer = 0
         ' A missing or non-numeric part adds 0, so "6.5" becomes 6005000 and an empty string
         ' becomes 0. Any fourth part is ignored.
-        If verindex.Length > 0 AndAlso IsNumeric(verindex(0)) Then concatVer += CInt(verindex(0)) * 1000000
-        If verindex.Length > 1 AndAlso IsNumeric(verindex(1)) Then concatVer += CInt(verindex(1)) * 1000
-        If verindex.Length > 2 AndAlso IsNumeric(verindex(2)) Then concatVer += CInt(verindex(2))
+        If versionParts.Length > 0 AndAlso IsNumeric(versionParts(0)) Then concatVer += CInt(versionParts(0)) * 1000000
+        If versionParts.Length > 1 AndAlso IsNumeric(versionParts(1)) Then concatVer += CInt(versionParts(1)) * 1000
+        If versionParts.Length > 2 AndAlso IsNumeric(versionParts(2)) Then concatVer += CInt(versionParts(2))
         Return concatVer
     End Function
     Public Shared Function EnableThisVersionToBeCompiled(ByVal version As String) As Boolean

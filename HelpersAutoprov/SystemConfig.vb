@@ -9,7 +9,7 @@ Public Class SystemConfig
     Public Shared Function SetVariables(ByRef softwareFolder As String, WC_CONFIG_DATA_PATH As String) As Boolean
         Dim success As Boolean = False
         Dim ds As New DataSet
-        ' A missing or unreadable file throws from ReadXml, as nothing here catches it.
+        ' A missing or unreadable file throws from File.ReadAllText, bad XML from ReadXml, as nothing here catches it.
         ds.ReadXml(New IO.StringReader(IO.File.ReadAllText(GetXmlPath(WC_CONFIG_DATA_PATH))))
         Dim dt As DataTable
         Dim row As DataRow

@@ -24,12 +24,12 @@ Public Class dbSync
 
             ' One SyncResult per target server. The list is empty if the server type is neither
             ' Primary nor Fallback, or if no primary server is enabled.
-            Dim toreturn As New List(Of SyncResult)
+            Dim results As New List(Of SyncResult)
 
             Dim license As XLicense.Lic = Application.GetApplicationGlobalVariable("Application_License")
 
             'Time stamp
-            Dim stampTimeStamp As DateTime = New DateTime(1899, 12, 31)
+            Dim stampTimeStamp As DateTime = Consts.Config.Sync.PhoneLicenses.TimeStamp
 
             Dim currentConfig As AutoprovLibs.v2.Structures.Config = AutoprovLibs.v2.Config.GetConfig(True)
             Dim phoneSync As AutoprovLibs.v2.Structures.Config.ServerSync = currentConfig.ServerSyncs.Find(Function(x) x.Type = AutoprovLibs.v2.Structures.Config.SyncType.PhoneLicenses)
@@ -50,7 +50,7 @@ Public Class dbSync
                 ' which pairing they belong to.
                 SyncResult.RequesterServer = New SyncResult.Server With {.GUID = license.serverGUID, .URI = license.autoprovURL}
                 SyncResult.TargetServer = New SyncResult.Server With {.GUID = license.fallbackServerGUID, .Description = license.fallbackDescription, .URI = license.fallbackAutoprovURL}
-                toreturn.Add(SyncResult)
+                results.Add(SyncResult)
 
             ElseIf license.serverType = XLicense.Enums.ServerType.Fallback Then
 
@@ -66,7 +66,7 @@ Public Class dbSync
                         stampTimeStamp, license.saltKey, ps.AutoprovURL)
                     SyncResult.RequesterServer = New SyncResult.Server With {.GUID = license.serverGUID, .URI = license.autoprovURL}
                     SyncResult.TargetServer = New SyncResult.Server With {.GUID = ps.ServerGUID, .Description = ps.Description, .URI = ps.AutoprovURL}
-                    toreturn.Add(SyncResult)
+                    results.Add(SyncResult)
 
 
                 Next
@@ -74,7 +74,7 @@ Public Class dbSync
 
             End If
 
-            Return toreturn
+            Return results
 
         End Function
 
@@ -130,15 +130,15 @@ Public Class dbSync
             End Try
 
             If response IsNot Nothing Then
-                Dim stream2 As Stream = response.GetResponseStream()
-                Dim reader As New BinaryReader(stream2)
+                Dim responseStream As Stream = response.GetResponseStream()
+                Dim reader As New BinaryReader(responseStream)
 
                 ' Reads exactly the announced Content-Length, so the partner must send that
                 ' header.
                 Dim length As Integer = Convert.ToInt32(response.ContentLength)
                 data = reader.ReadBytes(length)
                 reader.Close()
-                stream2.Close()
+                responseStream.Close()
                 response.Close()
             End If
 
@@ -156,26 +156,26 @@ Public Class dbSync
                         Result.Errors = SyncResponse.Errors
                     Else
 
-                        ' The same considered counter is handed to every save and delete call and
-                        ' is reported as CountUpdateErrors.
-                        Dim considered_ninja_keys_license_codes As Integer = 0
+                        ' The same error counter is handed to every save and delete call and is
+                        ' reported as CountUpdateErrors.
+                        Dim update_errors As Integer = 0
                         Dim inserted_ninja_keys_license_codes As Integer = 0
                         Dim inserted_ninja_keys_license_codes_params As Integer = 0
                         Dim inserted_ninja_keys_license_codes_phoneids As Integer = 0
                         Dim inserted_ninja_keys_license_codes_logs As Integer = 0
 
                         'saving ninja_keys_license_codes
-                        Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, SyncResponse.LicenseCodes, considered_ninja_keys_license_codes, 0, inserted_ninja_keys_license_codes)
+                        Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, SyncResponse.LicenseCodes, update_errors, 0, inserted_ninja_keys_license_codes)
 
                         'saving ninja_keys_license_codes_params
-                        Queries.Sync.SaveLicenseCodesParams(SyncResponse.LicenseCodesParams, considered_ninja_keys_license_codes, 0, inserted_ninja_keys_license_codes_params)
+                        Queries.Sync.SaveLicenseCodesParams(SyncResponse.LicenseCodesParams, update_errors, 0, inserted_ninja_keys_license_codes_params)
 
-                        'saving ninja_keys_license_phoneids
-                        Queries.Sync.SaveLicenseCodesPhoneIDs(SyncResponse.LicenseCodesPhoneIDs, considered_ninja_keys_license_codes, 0, inserted_ninja_keys_license_codes_phoneids)
+                        'saving ninja_keys_license_codes_phoneids
+                        Queries.Sync.SaveLicenseCodesPhoneIDs(SyncResponse.LicenseCodesPhoneIDs, update_errors, 0, inserted_ninja_keys_license_codes_phoneids)
 
                         'delete phone id
                         Dim deleted_ninja_keys_license_codes_phoneids As Integer = 0
-                        Queries.Sync.DeletePhoneIDs(SyncResponse.LicenseCodesPhoneIDsDeletes, considered_ninja_keys_license_codes, deleted_ninja_keys_license_codes_phoneids)
+                        Queries.Sync.DeletePhoneIDs(SyncResponse.LicenseCodesPhoneIDsDeletes, update_errors, deleted_ninja_keys_license_codes_phoneids)
 
 
                         'loading the license result
@@ -184,7 +184,7 @@ Public Class dbSync
                         Result.CountLicenseCodesPhoneIDs = inserted_ninja_keys_license_codes_phoneids
                         Result.CountLicenseCodesLogs = inserted_ninja_keys_license_codes_logs
                         Result.CountLicenseCodesPhoneIDsDeletes = deleted_ninja_keys_license_codes_phoneids
-                        Result.CountUpdateErrors = considered_ninja_keys_license_codes
+                        Result.CountUpdateErrors = update_errors
 
                         'we save the timestamps
                         Dim currentConfig As AutoprovLibs.v2.Structures.Config = AutoprovLibs.v2.Config.GetConfig(True)

@@ -556,7 +556,7 @@ Partial Class services
             If Not Queries2.ImportAccounts.GroupExists(schemeGUID, groupGUID) Then Exit Sub
 
             'remove existing accounts
-            If DoRemoveExistingAccounts Then Queries2.ImportAccounts.RemoveExstingAccounts(groupGUID)
+            If DoRemoveExistingAccounts Then Queries2.ImportAccounts.RemoveExistingAccounts(groupGUID)
 
             Dim insertCount As Integer = 0
             Queries2.ImportAccounts.ImportAccounts(insertCount, schemeGUID, groupGUID, tabAccount, tabPcInfo, tabCredentials)

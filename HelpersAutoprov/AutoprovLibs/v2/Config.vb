@@ -29,9 +29,7 @@ Public Class Config
             Dim doc As Xml.XmlDocument = HelpersObnorelPublic.Data.GenericToXML(configObj, "NinjaAutoprov")
             doc.Save(Config.GetConfigFilePath)
 
-            Dim ctx As HttpContext = HttpContext.Current
-            Dim appState As HttpApplicationState = ctx.Application
-            appState("Application_Configuration") = configObj
+            HttpContext.Current.Application("Application_Configuration") = configObj
 
             Return True
         Catch ex As Exception
@@ -40,8 +38,7 @@ Public Class Config
         Return False
     End Function
     Public Shared Function GetConfig(forceReadFromFile As Boolean) As Structures.Config
-        Dim ctx As HttpContext = HttpContext.Current
-        Dim appState As HttpApplicationState = ctx.Application
+        Dim appState As HttpApplicationState = HttpContext.Current.Application
         Dim retVal As Structures.Config = CType(appState("Application_Configuration"), Structures.Config)
         Dim confFilepath As String = Config.GetConfigFilePath()
         Dim confCreate As Boolean = False, doBackup As Boolean = True
@@ -83,8 +80,8 @@ Public Class Config
     End Function
 
     Private Shared Function CreateNewDefaultConfig() As Structures.Config
-        Dim _syncTypes As New List(Of Structures.Config.ServerSync)
-        With _syncTypes
+        Dim serverSyncs As New List(Of Structures.Config.ServerSync)
+        With serverSyncs
             .Add(New Structures.Config.ServerSync With {
                  .Enabled = False,
                  .Type = Enums.Sync.SyncType.PhoneLicenses,
@@ -109,7 +106,7 @@ Public Class Config
             .LogLicenseValidation = False,
             .LogSoftwareSign = False,
             .LogSoftwarePatchInfo = False,
-            .ServerSyncs = _syncTypes
+            .ServerSyncs = serverSyncs
         }
         If Not IO.File.Exists(GetConfigFilePath()) Then SaveConfig(retVal)
         Return retVal
