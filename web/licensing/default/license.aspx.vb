@@ -108,7 +108,7 @@ Public Class licensing_default_license
     ''' <summary>
     ''' These are relative handler URLs; each call appends this page's query string.
     ''' </summary>
-    Private Const pURL_ASHX_ActivateNewLicense As String = "../handlers/license_activate_new_trial.ashx"
+    Private Const pURL_ASHX_ActivateNewTrial As String = "../handlers/license_activate_new_trial.ashx"
     Private Const pURL_ASHX_RegisterPhone As String = "../handlers/license_register_phone.ashx"
     Private Const pURL_ASHX_UnregisterPhone As String = "../handlers/license_unregister_phone.ashx"
     Private Const pURL_ASHX_GenerateDemo As String = "../handlers/license_generate_demo.ashx"
@@ -150,7 +150,7 @@ Public Class licensing_default_license
         Response.Cache.SetAllowResponseInBrowserHistory(False)
 
         Response.Headers.Add("melvarex_provisioning", "valid")
-        Dim conStr, table_KeysLicense, table_KeysLicenseAPB, table_KeysLicenseAPV As String
+        Dim table_KeysLicense, table_KeysLicenseAPB, table_KeysLicenseAPV As String
         Dim ex As Exception
 
         Try
@@ -165,8 +165,8 @@ Public Class licensing_default_license
 
         ' Schemes listed in dalmeTro are served by a separate license page.
         If pRequest.scheme.GUID > "" Then
-            For Each ln_fon As XLicense.LicDalmetro In pXLicense.dalmeTro
-                If pRequest.scheme.GUID = ln_fon.SchemeGUID Then
+            For Each dalmetroScheme As XLicense.LicDalmetro In pXLicense.dalmeTro
+                If pRequest.scheme.GUID = dalmetroScheme.SchemeGUID Then
                     ' Response.Redirect with one argument ends the response, so the rest of Init
                     ' does not run for these schemes. The query string is passed on unchanged.
                     Response.Redirect("../dalmetro/license.aspx" & Request.Url.Query)
@@ -175,12 +175,12 @@ Public Class licensing_default_license
             Next
         End If
 
-        conStr = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
+        table_KeysLicense = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes)
         table_KeysLicenseAPB = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_keys_license_codes_phoneids)
         table_KeysLicenseAPV = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)
         pHelpersKeysLicense = New KeysLicense(pXLicense.Licensing.TrialDays, _
             "YOUR_LICENSE_SECRET", _
-            conStr, _
+            table_KeysLicense, _
             table_KeysLicenseAPB, _
             table_KeysLicenseAPV)
 
@@ -434,7 +434,7 @@ Public Class licensing_default_license
         Dim ge As New HelpersLicensing_2015.DoAction
         Dim lir As Enums.ResponseStatus = 0
         Dim newLic() As Byte = Nothing
-        Dim Err As String = ""
+        Dim errorMessage As String = ""
 
         HelpersLicensing_2015.GenarateDemoAPR(Request.PhysicalApplicationPath, _
                                            customerNumber, _
@@ -444,7 +444,7 @@ Public Class licensing_default_license
                                            pXLicense.autoprovURL, _
                                            pRequest.schemeParams, _
                                            newLic, _
-                                           Err)
+                                           errorMessage)
         ' The generated demo license reaches the client base64-encoded in hid_License.
         hid_License.Value = Convert.ToBase64String(newLic, Base64FormattingOptions.None)
 
@@ -453,7 +453,7 @@ Public Class licensing_default_license
         ' enableSoftphoneApiStart clears it again when the user clicks one of the action buttons.
         hid_disableSoftphoneApiStart.Value = 1
 
-        If (Err > "") Or (newLic Is Nothing) Then
+        If (errorMessage > "") Or (newLic Is Nothing) Then
             Return
         End If
 
@@ -545,7 +545,7 @@ Public Class licensing_default_license
                 End If
             End If
 
-        Else 'license key has been submitted
+        Else 'a license key or a customer number has been submitted
             ' Only a customer number came in. The key is looked up for the current LicID first,
             ' then for LicID_Left; a hit on LicID_Left moves that registration to the current
             ' LicID.
@@ -598,7 +598,7 @@ Public Class licensing_default_license
                 Return
             End If
 
-            Dim phId As Enums.PhoneStatus = HelpersAutoprov.LICID.GetPhoneStatus(jugg, pRequest.LicID, pRequest.LicID_Left)
+            Dim phoneStatus As Enums.PhoneStatus = HelpersAutoprov.LICID.GetPhoneStatus(jugg, pRequest.LicID, pRequest.LicID_Left)
             Dim regPhonesCount, waitingActivationCount, pendingDeactivationCount As Integer
 
             regPhonesCount = jugg.PhoneIDs.FindAll(Function(x) x.PhoneStatus = Enums.PhoneStatus.Registered).Count
@@ -611,7 +611,7 @@ Public Class licensing_default_license
             ' pending deactivation leaves 1, and 5 seats with 6 OK shows 0 rather than -1.
             val_summary_cnt_available.Text = Math.Max(0, (jugg.LicenseCounterOrig - regPhonesCount - pendingDeactivationCount))
 
-            Select Case phId
+            Select Case phoneStatus
                 Case Enums.PhoneStatus.Registered
                     ' These hidden fields are what the unregister and demo AJAX calls send. They
                     ' are filled only for a phone in OK status.
@@ -619,16 +619,16 @@ Public Class licensing_default_license
                     hid_licenseKey.Value = jugg.LicenseKey
 
                     If pRequest.Window = ParentWindow.TfrmSettingsEditor Then
-                        Dim cutmp As String = jugg.CustomerNumber
-                        If cutmp > "" Then
+                        Dim displayCustomerNumber As String = jugg.CustomerNumber
+                        If displayCustomerNumber > "" Then
                             ' Only a leading "7107-" is removed, once, for display in the text
                             ' box.
-                            If cutmp.StartsWith("7107-") Then
-                                cutmp = Replace(cutmp, "7107-", "", 1, 1)
+                            If displayCustomerNumber.StartsWith("7107-") Then
+                                displayCustomerNumber = Replace(displayCustomerNumber, "7107-", "", 1, 1)
                             End If
                         End If
 
-                        tbox_customerNumber.Text = cutmp
+                        tbox_customerNumber.Text = displayCustomerNumber
 
                         If jugg.IsTestKey Then
                             div_page_license_form_summary_trial.Visible = True
@@ -714,20 +714,19 @@ Public Class licensing_default_license
 
 
         ' The handler gets this page's query string, so it sees the same request parameters.
-        Dim JsHandlerUrl As String = pURL_ASHX_ActivateNewLicense & Request.Url.Query
+        Dim JsHandlerUrl As String = pURL_ASHX_ActivateNewTrial & Request.Url.Query
 
-        Dim jqxBefore As New StringBuilder
-        ' The script in jqxBefore reads xhr and the global enable_xhr declared by LoadJS.
-        jqxBefore.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
+        Dim jqxFail As New StringBuilder
+        ' The script in jqxFail reads xhr and the global enable_xhr declared by LoadJS.
+        jqxFail.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
         ' onClick___{0} is built from the ClientID. It must name a handler variable that LoadJS
         ' declares with the plain control ID, so these controls need a ClientID equal to their ID.
-        jqxBefore.AppendFormat(nl & " $('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_trial_new_start.ClientID)
+        jqxFail.AppendFormat(nl & " $('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_trial_new_start.ClientID)
 
         Dim jqxDone As New StringBuilder
         jqxDone.Append(nl & "     var check_message = 'jqx no data (new trial)', check_class = 'span_check_error';")
         jqxDone.Append(nl & "     if (data) {")
-        ' Any ResponseStatus above _9000 counts as success. showInfo in LoadJS uses the literal
-        ' 9000 for the same split.
+        ' Any ResponseStatus above _9000 counts as success, as in showInfo of LoadJS.
         jqxDone.AppendFormat(nl & "   if ((data.ResponseStatus)>{0}) {{", CInt(Enums.ResponseStatus._9000))
         jqxDone.AppendFormat(nl & "       check_message = '{0}';", pt_trialActivationSuccess)
         jqxDone.Append(nl & "             check_class = 'span_check_ok';")
@@ -742,7 +741,7 @@ Public Class licensing_default_license
         jqxDone.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_trial_new_start.ClientID)
         jqxDone.AppendFormat(nl & "$('#{0}').AK_AjaxCheckOK( {{ html:check_message, addClass:check_class }} );", span_check.ClientID)
 
-        jQueryAjax_ActivateNewTrial = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, "", jqxDone.ToString, jqxBefore.ToString, "")
+        jQueryAjax_ActivateNewTrial = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, "", jqxDone.ToString, jqxFail.ToString, "")
     End Function
 
     ''' <summary>
@@ -755,22 +754,22 @@ Public Class licensing_default_license
         Dim cuNr As String = IIf(stillValidTrial, hid_stillValidTrial_customerNumber.ClientID, tbox_customerNumber.ClientID)
         Dim licKey As String = IIf(stillValidTrial, hid_stillValidTrial_licenseKey.ClientID, tbox_licenseKey.ClientID)
         Dim div1 As String = IIf(stillValidTrial, div_page_license_trial_not_expired_start.ClientID, div_page_license_form_activate.ClientID)
-        Dim divDone As String = IIf(stillValidTrial, pt_trialReactivationSuccess, pt_activationSuccess)
+        Dim successMessage As String = IIf(stillValidTrial, pt_trialReactivationSuccess, pt_activationSuccess)
         Dim nl As String = Environment.NewLine
 
         Dim JsHandlerUrl As String = pURL_ASHX_RegisterPhone & Request.Url.Query
 
         Dim jqxData As String = String.Format("'data': JSON.stringify({{ CustomerNumber:$('#{0}').val(), LicenseKey:$('#{1}').val() }})", cuNr, licKey)
 
-        Dim jqxBefore As New StringBuilder
-        jqxBefore.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
-        jqxBefore.AppendFormat(nl & " $('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div1)
+        Dim jqxFail As New StringBuilder
+        jqxFail.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
+        jqxFail.AppendFormat(nl & " $('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div1)
 
         Dim jqxDone As New StringBuilder
         jqxDone.Append(nl & "     var check_message = 'jqx no data (register phone)', check_class = 'span_check_error';")
         jqxDone.Append(nl & "     if (data) {")
         jqxDone.AppendFormat(nl & "   if ((data.ResponseStatus)>{0}) {{", CInt(Enums.ResponseStatus._9000))
-        jqxDone.AppendFormat(nl & "       check_message = '{0}';", divDone)
+        jqxDone.AppendFormat(nl & "       check_message = '{0}';", successMessage)
         jqxDone.Append(nl & "             check_class = 'span_check_ok';")
         jqxDone.AppendFormat(nl & "       $('#{0}').val(data.LicenseKey);", hid_License.ClientID)
         jqxDone.AppendFormat(nl & "       $('#{0}').val(data.SoftphoneAPI);", hid_SoftphoneApi.ClientID)
@@ -783,14 +782,14 @@ Public Class licensing_default_license
         jqxDone.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div1)
         jqxDone.AppendFormat(nl & "$('#{0}').AK_AjaxCheckOK( {{ html:check_message, addClass:check_class }} );", span_check.ClientID)
 
-        jQueryAjax_RegisterPhone = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxBefore.ToString, "")
+        jQueryAjax_RegisterPhone = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxFail.ToString, "")
     End Function
 
     ''' <summary>
     ''' Builds the AJAX call that unregisters the phone. It is reached only through the confirm
     ''' dialog.
     ''' </summary>
-    Private Function jQueryAjax_UnegisterPhone() As StringBuilder
+    Private Function jQueryAjax_UnregisterPhone() As StringBuilder
         Dim nl As String = Environment.NewLine
 
         Dim JsHandlerUrl As String = pURL_ASHX_UnregisterPhone & Request.Url.Query
@@ -799,9 +798,9 @@ Public Class licensing_default_license
         ' a phone in OK status.
         Dim jqxData As String = String.Format("'data': JSON.stringify({{ CustomerNumber:$('#{0}').val(), LicenseKey:$('#{1}').val() }})", hid_customerNumber.ClientID, hid_licenseKey.ClientID)
 
-        Dim jqxBefore As New StringBuilder
-        jqxBefore.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
-        jqxBefore.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_form_deactivate.ClientID)
+        Dim jqxFail As New StringBuilder
+        jqxFail.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
+        jqxFail.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_form_deactivate.ClientID)
 
         Dim jqxDone As New StringBuilder
         jqxDone.Append(nl & "     var check_message = 'jqx no data (unregister phone)', check_class = 'span_check_error';")
@@ -820,7 +819,7 @@ Public Class licensing_default_license
         jqxDone.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___{0} }});", div_page_license_form_deactivate.ClientID)
         jqxDone.AppendFormat(nl & "$('#{0}').AK_AjaxCheckOK( {{ html:check_message, addClass:check_class }} );", span_check.ClientID)
 
-        jQueryAjax_UnegisterPhone = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxBefore.ToString, "")
+        jQueryAjax_UnregisterPhone = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxFail.ToString, "")
     End Function
 
     ''' <summary>
@@ -833,11 +832,11 @@ Public Class licensing_default_license
 
         Dim jqxData As String = String.Format("'data': JSON.stringify({{ CustomerNumber:$('#{0}').val(), LicenseKey:$('#{1}').val() }})", hid_customerNumber.ClientID, hid_licenseKey.ClientID)
 
-        Dim jqxBefore As New StringBuilder
-        jqxBefore.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
+        Dim jqxFail As New StringBuilder
+        jqxFail.AppendFormat(nl & " $('#{0}').AK_AjaxCheckError({{ html:'{1}', enable_xhr:enable_xhr, status:xhr.status, statusText:xhr.statusText }});", span_check.ClientID, pt_handlerError)
         ' Both go-demo buttons share one handler, so both are released together.
-        jqxBefore.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___div_page_license_trial_go_demo }});", div_page_license_trial_new_go_demo.ClientID)
-        jqxBefore.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___div_page_license_trial_go_demo }});", div_page_license_trial_not_expired_go_demo.ClientID)
+        jqxFail.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___div_page_license_trial_go_demo }});", div_page_license_trial_new_go_demo.ClientID)
+        jqxFail.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___div_page_license_trial_go_demo }});", div_page_license_trial_not_expired_go_demo.ClientID)
 
         Dim jqxDone As New StringBuilder
         jqxDone.Append(nl & "     var check_message = 'jqx no data (unregister phone)', check_class = 'span_check_error';")
@@ -857,7 +856,7 @@ Public Class licensing_default_license
         jqxDone.AppendFormat(nl & "$('#{0}').deoverlayButton({{ handler:onClick___div_page_license_trial_go_demo }});", div_page_license_trial_not_expired_go_demo.ClientID)
         jqxDone.AppendFormat(nl & "$('#{0}').AK_AjaxCheckOK( {{ html:check_message, addClass:check_class }} );", span_check.ClientID)
 
-        jQueryAjax_GenerateDemo = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxBefore.ToString, "")
+        jQueryAjax_GenerateDemo = jQuery.jQueryAjax(JsHandlerUrl, pJS_ajax_timeout, jqxData, jqxDone.ToString, jqxFail.ToString, "")
     End Function
 
     ''' <summary>
@@ -871,7 +870,7 @@ Public Class licensing_default_license
         Dim WebShopURL As String = HelpersAutoprov.PhoneParams.GetAprParamValue(pRequest.schemeParams, "\CompilerValue\WebShopURL")
 
         ' This is declared globally because the AJAX error scripts test enable_xhr.
-        sbScript.AppendFormat(nl & "var enable_xhr = {0};", True.ToString.ToLower)
+        sbScript.AppendFormat(nl & "var enable_xhr = {0};", pJS_enable_xhr.ToString.ToLower)
 
         sbScript.Append(nl & "var enumResponseStatus = new Array();")
 
@@ -935,7 +934,7 @@ Public Class licensing_default_license
         sbScript.Append(nl & "}")
         sbScript.Append(nl & "function showInfo(index){")
         sbScript.AppendFormat(nl & "  $('#{0}').AK_AjaxCheckReset();", span_check.ClientID)
-        sbScript.Append(nl & "        if (index>9000) {")
+        sbScript.AppendFormat(nl & "        if (index>{0}) {{", CInt(Enums.ResponseStatus._9000))
         sbScript.AppendFormat(nl & "      $('#{0}').AK_AjaxCheckOK({{ html:getResponseStatusString(index) }});", span_check.ClientID)
         sbScript.Append(nl & "        } else {")
         sbScript.AppendFormat(nl & "      $('#{0}').AK_AjaxCheckError({{ html:getResponseStatusString(index) }});", span_check.ClientID)
@@ -996,7 +995,7 @@ Public Class licensing_default_license
         sbScript.Append(nl & "        hideConfirm();")
         sbScript.Append(nl & "        enableSoftphoneApiStart();")
         sbScript.AppendFormat(nl & "  $('#{0}').overlayButton();", div_page_license_form_deactivate.ClientID)
-        sbScript.Append(jQueryAjax_UnegisterPhone.ToString)
+        sbScript.Append(jQueryAjax_UnregisterPhone.ToString)
         sbScript.Append(nl & "}")
 
         ' Deactivation goes through this dialog; only its OK button calls deactivate.

@@ -14,7 +14,7 @@ Public Class license_dalmetro_get_status
         Dim response As New HelpersLicensing_2015.structures.HandlerResponse.ResponseSoftphoneAPI
         Dim jsonSer As New JavaScriptSerializer
 
-        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = 0
+        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = HelpersAutoprov.Enums.ResponseStatus.NotSet
 
         Dim license As HelpersAutoprov.XLicense.Lic = HttpContext.Current.Application("Application_License")
         Dim reqParams As New HelpersLicenseForm.RequestUrlParams(HttpContext.Current.Request, 1033)

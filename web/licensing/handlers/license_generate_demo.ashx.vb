@@ -22,7 +22,7 @@ Public Class license_generate_demo
         Dim reqParams As New HelpersLicenseForm.RequestUrlParams(HttpContext.Current.Request, 1033)
 
         Dim doAction As New HelpersLicensing_2015.DoAction
-        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = 0
+        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = HelpersAutoprov.Enums.ResponseStatus.NotSet
         Dim aprBytes As Byte() = Nothing
         Dim errorMessage As String = ""
 

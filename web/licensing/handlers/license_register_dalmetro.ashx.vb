@@ -12,7 +12,7 @@ Public Class license_register_dalmetro
         Dim response As New HelpersLicensing_2015.structures.HandlerResponse.ResponseSoftphoneAPI
         Dim jsonSer As New JavaScriptSerializer
 
-        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = 0
+        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = HelpersAutoprov.Enums.ResponseStatus.NotSet
         Dim aprBytes As Byte() = Nothing
         Dim errorMessage As String = ""
 

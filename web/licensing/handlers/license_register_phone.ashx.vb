@@ -103,16 +103,16 @@ Public Class license_register_phone
                 response_status = Enums.ResponseStatus.Phone_reregisteration_succeeded Or
                 response_status = Enums.ResponseStatus.Phone_new_registeration_succeeded Then
 
-            Dim hlr As New HelpersLicensing_2015.DoAction
+            Dim doAction As New HelpersLicensing_2015.DoAction
 
             Dim activationDate As Date = license_knr.LicenseDate
             If license.customerGUID = "6147583a1be845a5b015058a12f2844c" Then
                 activationDate = Now
             End If
-            hlr.GenerateKeyAPR(license_knr.LicenseKey, activationDate, Enums.RegUnregReason.Register_Manual, response_status, aprBytes, errorMessage)
+            doAction.GenerateKeyAPR(license_knr.LicenseKey, activationDate, Enums.RegUnregReason.Register_Manual, response_status, aprBytes, errorMessage)
 
             If errorMessage = "" And (Not aprBytes Is Nothing AndAlso aprBytes.Length > 0) Then
-                hlr.RegisterPhone(license_knr.LicenseKey, reqParams.LicID, reqParams.LicID_Left)
+                doAction.RegisterPhone(license_knr.LicenseKey, reqParams.LicID, reqParams.LicID_Left)
             End If
 
             Dim isVoipswitch As Boolean = (reqParams.Window = HelpersLicenseForm.ParentWindow.VoipSwitch)

@@ -32,7 +32,7 @@ Public Class license_unregister_phone
 
 
         Dim doAction As New HelpersLicensing_2015.DoAction
-        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = 0
+        Dim responseStatus As HelpersAutoprov.Enums.ResponseStatus = HelpersAutoprov.Enums.ResponseStatus.NotSet
         Dim aprBytes As Byte() = Nothing
         Dim errorMessage As String = ""
 
