@@ -151,6 +151,7 @@ Public Class LibraryTests
         Dim backup = DataFolder & "config.bkp.ini"
         Dim original = File.ReadAllText(iniPath)
         Try
+            AutoprovLibs.v2.Config.GetConfig(True)
             File.Delete(backup)
             File.WriteAllText(iniPath, "no xml")
             Dim kept = AutoprovLibs.v2.Config.GetConfig(True)
