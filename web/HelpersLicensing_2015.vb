@@ -39,8 +39,8 @@ Public Class HelpersLicensing_2015
     End Function
 
     ''' <summary>
-    ''' Returns Nothing when the template is missing (status Could_not_load_APR_template) and sets
-    ''' err when the buffer cannot be made.
+    ''' Returns Could_not_load_APR_template when the template is missing and
+    ''' Error_while_generating_license when the buffer cannot be made, each with err set; otherwise NotSet.
     ''' </summary>
     Private Shared Function BuildAPR(appPath As String, aprParams As List(Of PhoneParams.AprParam), ByRef apr As Byte(), ByRef err As String) As Enums.ResponseStatus
         Dim templatePath As String = Path.Combine(appPath, "App_Data", AprTemplateFile)
@@ -108,7 +108,7 @@ Public Class HelpersLicensing_2015
             Dim result As Enums.ResponseStatus = BuildAPR(HttpRuntime.AppDomainAppPath, aprParams, apr, err)
             If result <> Enums.ResponseStatus.NotSet Then
                 status = result
-            ElseIf status <= 9000 Then
+            ElseIf status <= Enums.ResponseStatus._9000 Then
                 status = Enums.ResponseStatus.Phone_new_registeration_succeeded
             End If
         End Sub

@@ -510,7 +510,7 @@ Partial Class licenseRequest
         Dim dtHeader As New DataTable("Data")
 
         Dim dcRequestType As DataColumn = New DataColumn("RequestType", GetType(Integer))
-        Dim dcRequestKey As New DataColumn("LicenseKey", GetType(String))
+        Dim dcLicenseKey As New DataColumn("LicenseKey", GetType(String))
 
         Dim dcSaltKey As New DataColumn("SaltKey", GetType(String))
         Dim dcCustomerGUID As New DataColumn("CustomerGUID", GetType(String))
@@ -526,7 +526,7 @@ Partial Class licenseRequest
 
         With dtHeader
             .Columns.Add(dcRequestType)
-            .Columns.Add(dcRequestKey)
+            .Columns.Add(dcLicenseKey)
             .Columns.Add(dcSaltKey)
             .Columns.Add(dcCustomerGUID)
             .Columns.Add(dcSchemeGUID)

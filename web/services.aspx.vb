@@ -73,8 +73,8 @@ Partial Class services
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<table>")
-        For Each x As String In Request.ServerVariables()
-            sb.AppendFormat("<tr><td>{0}</td><td>:</td><td>{1}</td></tr>", x, Request(x))
+        For Each varName As String In Request.ServerVariables()
+            sb.AppendFormat("<tr><td>{0}</td><td>:</td><td>{1}</td></tr>", varName, Request(varName))
         Next
         sb.Append("</table>")
 
@@ -132,8 +132,7 @@ Partial Class services
         Response.Write(sb)
     End Sub
     Private Sub ResponseDbAnything()
-        Dim GUID As String = HelpersAutoprov.Queries.GlobalQueries.GetFirstAgentGUID()
-        Response.Write(GUID)
+        Response.Write(HelpersAutoprov.Queries.GlobalQueries.GetFirstAgentGUID())
     End Sub
     Private Sub ResponseTimestamp()
         HelpersObnorelPublic.HTTP.ResponseString(Format(Now, "yyyyMMddHHmmss"))
@@ -165,11 +164,11 @@ Partial Class services
         'services.aspx?dsp=FB6AEB71252F7C54440AB62C8A15BC63YzrAVvsdHq6HDGE9APBFuQ==&lsb=NINJA_INSTALLER.zip
         Dim executed As Boolean = False
 
-        Dim x As String = Request.Url.Query
-        x = x.Substring(1)
-        x = System.Web.HttpUtility.UrlDecode(x)
-        x = DecryptString(x, "")
-        Dim paramsArray() As String = Split(x, "&")
+        Dim query As String = Request.Url.Query
+        query = query.Substring(1)
+        query = System.Web.HttpUtility.UrlDecode(query)
+        query = DecryptString(query, "")
+        Dim paramsArray() As String = Split(query, "&")
         Dim SchemeGUID As String = paramsArray(0)
         Dim extFile As String = ".exe"
         If paramsArray.Length > 1 Then
@@ -210,16 +209,16 @@ Partial Class services
                 Dim extFileForDef As String = extFile.ToLower
                 Dim defTime As New Date(1899, 12, 31)
                 If dirInfo.Exists Then
-                    For Each x2 As FileInfo In dirInfo.GetFiles
-                        If x2.Name.ToLower.IndexOf(archiveName.ToLower) > -1 And x2.Extension.ToLower = extFileForDef Then
-                            If x2.LastWriteTime > defTime Then defFile = x2.FullName : defTime = x2.LastWriteTime
+                    For Each candidateFile As FileInfo In dirInfo.GetFiles
+                        If candidateFile.Name.ToLower.IndexOf(archiveName.ToLower) > -1 And candidateFile.Extension.ToLower = extFileForDef Then
+                            If candidateFile.LastWriteTime > defTime Then defFile = candidateFile.FullName : defTime = candidateFile.LastWriteTime
                         End If
                     Next
                 End If
                 If defFile > "" Then
-                    Dim ErrMsg1 As String = ""
-                    Dim buffer() As Byte = FileToByteArray(ErrMsg1, defFile)
-                    If ErrMsg1 = "" Then
+                    Dim errMsg As String = ""
+                    Dim buffer() As Byte = FileToByteArray(errMsg, defFile)
+                    If errMsg = "" Then
                         'respose to client
                         executed = True
                         ResponseBYTE(buffer, archiveName, ResponseType.Attachment, Nothing, False)
@@ -239,7 +238,6 @@ Partial Class services
                                                      dbTables.ninja_schemes _
                                                     }
         Dim dataExp() As Byte = Queries2.ImportExport.ExportDatabase(dbt, Nothing)
-        Dim dsLen As Integer = If(dataExp IsNot Nothing, dataExp.Length, 0)
         ResponseBYTE(dataExp, "data.bin", ResponseType.Attachment, Nothing, False)
     End Sub
 
@@ -265,8 +263,8 @@ Partial Class services
                     Try
                         Dim logFileName As String = Path.Combine(Request.PhysicalApplicationPath, String.Format("{0}\{1}_REQUEST_external.xml", acsLogSaveFolder, Format(Now, "yyyyMMdd_HHmmss")))
                         dsRequest.WriteXml(logFileName, XmlWriteMode.IgnoreSchema)
-                    Catch ex9 As Exception
-                        Dim errmsg2 As String = ex9.Message
+                    Catch ex As Exception
+                        Dim errmsg2 As String = ex.Message
                     End Try
                 End If
             Catch ex As Exception
@@ -335,33 +333,33 @@ Partial Class services
                 End Try
 
                 'get ACS login/pwd for local radius server
-                Dim enbLcid As Boolean = False
-                Dim lcidUsername As String = ""
-                Dim lcidPassword As String = ""
+                Dim acsAuthEnabled As Boolean = False
+                Dim acsAuthUsername As String = ""
+                Dim acsAuthPassword As String = ""
                 Dim sbNinjaParams As New System.Text.StringBuilder
                 For Each r As DataRow In dtRequestNinjaParam.Rows
                     If r.Item("name") > "" AndAlso r.Item("name").ToString.ToLower = "\ProjectSpecial\ACSAuth\Enabled".ToLower Then
-                        enbLcid = r.Item("value") = 1
+                        acsAuthEnabled = r.Item("value") = 1
                     End If
                     If r.Item("name") > "" AndAlso r.Item("name").ToString.ToLower = "\ProjectSpecial\ACSAuth\Username".ToLower Then
-                        lcidUsername = r.Item("value")
+                        acsAuthUsername = r.Item("value")
                     End If
                     If r.Item("name") > "" AndAlso r.Item("name").ToString.ToLower = "\ProjectSpecial\ACSAuth\Password".ToLower Then
-                        lcidPassword = r.Item("value")
+                        acsAuthPassword = r.Item("value")
                     End If
                     sbNinjaParams.AppendFormat("{0}={1}{2}", r.Item("name"), r.Item("value"), Environment.NewLine)
                 Next
-                enbLcid = enbLcid And Licensing_ENABLED_plainapp
+                acsAuthEnabled = acsAuthEnabled And Licensing_ENABLED_plainapp
 
-                Dim drParams As DataRow = Queries2.XWCG.getParams(SchemeProfile.GUID, "", ParamsTypes.General, MessageTypes.NotSet)
-                Dim drParams2 As DataRow = Queries2.XWCG.getParams(SchemeProfile.GUID, "", ParamsTypes.NinjaWizard_GUI, MessageTypes.NotSet)
-                Dim params2 As String = ""
-                Dim params As String = ""
-                If drParams IsNot Nothing Then
-                    params = drParams.Item("Params")
+                Dim drGeneralParams As DataRow = Queries2.XWCG.getParams(SchemeProfile.GUID, "", ParamsTypes.General, MessageTypes.NotSet)
+                Dim drWizardParams As DataRow = Queries2.XWCG.getParams(SchemeProfile.GUID, "", ParamsTypes.NinjaWizard_GUI, MessageTypes.NotSet)
+                Dim wizardParams As String = ""
+                Dim generalParams As String = ""
+                If drGeneralParams IsNot Nothing Then
+                    generalParams = drGeneralParams.Item("Params")
                 End If
-                If drParams2 IsNot Nothing Then
-                    params2 = drParams2.Item("Params")
+                If drWizardParams IsNot Nothing Then
+                    wizardParams = drWizardParams.Item("Params")
                 End If
 
                 If _softwareFolder = "" Then
@@ -385,15 +383,15 @@ Partial Class services
                 'create software components
                 Dim destination_folder As String = ""
                 Dim brandIsAllowed As Boolean = SchemeProfile.isBrand And _license.enableBranding
-                Dim langID As String = ""
-                Dim brandID As String = ""
-                Dim langName As String = ""
-                Dim emptyXML As Boolean = False
+                Dim brandFileName As String = ""
+                Dim archiveName As String = ""
+                Dim checkExeName As String = ""
+                Dim licenseValidation As Boolean = False
                 Dim retMSG As String = ""
 
-                SoftwareNEW.SetValues(_license, brandIsAllowed, SchemeProfile.brandId, params2, langID, brandID, langName, emptyXML)
+                SoftwareNEW.SetValues(_license, brandIsAllowed, SchemeProfile.brandId, wizardParams, brandFileName, archiveName, checkExeName, licenseValidation)
 
-                Dim APRBUFFER() As Byte = SoftwareNEW.GenerateAPR(_license, swareTemplateID, SchemeProfile, params2, params, sbNinjaParams.ToString, True)
+                Dim APRBUFFER() As Byte = SoftwareNEW.GenerateAPR(_license, swareTemplateID, SchemeProfile, wizardParams, generalParams, sbNinjaParams.ToString, True)
 
                 If APRBUFFER Is Nothing OrElse APRBUFFER.Length = 0 Then
                     ResponseErrorXML(ResponseErrorType.APR_buffer_is_empty, acsLogSave, acsLogSaveFolder)
@@ -402,7 +400,7 @@ Partial Class services
 
                 Try
                     Dim signSoftware As Boolean = _license.enableSignSoftware
-                    AutoprovLibs.v2.Setup.BuildPhoneSfx(retMSG, SOFTWAREBUFFER, destination_folder, APRBUFFER, _softwareFolder, swareTemplateFOLDER, SchemeProfile.GUID, brandName, brandIsAllowed, langID, brandID, params2, True, signSoftware)
+                    AutoprovLibs.v2.Setup.BuildPhoneSfx(retMSG, SOFTWAREBUFFER, destination_folder, APRBUFFER, _softwareFolder, swareTemplateFOLDER, SchemeProfile.GUID, brandName, brandIsAllowed, brandFileName, archiveName, wizardParams, True, signSoftware)
                 Catch ex As Exception
                     ResponseErrorXML(ResponseErrorType.Error_while_compiling_brand, acsLogSave, acsLogSaveFolder, retMSG & ControlChars.Cr & ControlChars.Cr & ex.Message)
                     Return
@@ -413,8 +411,8 @@ Partial Class services
                     Return
                 End If
                 'respose to client
-                If Not brandID.EndsWith(".exe") Then brandID = brandID & ".exe"
-                ResponseBYTE(SOFTWAREBUFFER, brandID, ResponseType.Attachment, Nothing, False)
+                If Not archiveName.EndsWith(".exe") Then archiveName = archiveName & ".exe"
+                ResponseBYTE(SOFTWAREBUFFER, archiveName, ResponseType.Attachment, Nothing, False)
                 Return
             End If
 
@@ -443,22 +441,22 @@ Partial Class services
 
     Private Sub ResponseErrorXML(ByVal errorCode As ResponseErrorType, ByVal acsLogSave As Boolean, ByVal acsLogSaveFolder As String, Optional exceptionMessage As String = "")
 
-        Dim x As New XmlDocument
-        Dim xRoot As XmlElement = x.CreateElement("NinjaAutoprov")
-        x.AppendChild(xRoot)
+        Dim xDoc As New XmlDocument
+        Dim xRoot As XmlElement = xDoc.CreateElement("NinjaAutoprov")
+        xDoc.AppendChild(xRoot)
 
-        Dim xE As XmlElement = x.CreateElement("Error")
-        xRoot.AppendChild(xE)
+        Dim xError As XmlElement = xDoc.CreateElement("Error")
+        xRoot.AppendChild(xError)
 
-        AppendNode(xE, "TimeStamp", Format(Now, "yyyy-MM-ddTHH:mm:ss"))
-        AppendNode(xE, "ErrorCode", errorCode)
-        AppendNode(xE, "ErrorString", Replace([Enum].GetName(GetType(ResponseErrorType), errorCode), "_", " "))
-        If exceptionMessage > "" Then AppendNode(xE, "Exception", exceptionMessage)
+        AppendNode(xError, "TimeStamp", Format(Now, "yyyy-MM-ddTHH:mm:ss"))
+        AppendNode(xError, "ErrorCode", errorCode)
+        AppendNode(xError, "ErrorString", Replace([Enum].GetName(GetType(ResponseErrorType), errorCode), "_", " "))
+        If exceptionMessage > "" Then AppendNode(xError, "Exception", exceptionMessage)
 
         If acsLogSave Then
             Dim logFileName As String = String.Format("services_webrequest_response_{0}.xml", Format(Now, "yyyyMMdd_HHmmss"))
             Try
-                x.Save(Path.Combine(acsLogSaveFolder, logFileName))
+                xDoc.Save(Path.Combine(acsLogSaveFolder, logFileName))
             Catch ex As Exception
 
             End Try
@@ -466,22 +464,22 @@ Partial Class services
 
         Response.Clear()
         Response.StatusCode = 200
-        Response.Write(x.OuterXml)
+        Response.Write(xDoc.OuterXml)
         Response.Flush()
         Response.Close()
     End Sub
 
-    Private Sub AppendNode(ByVal parentNode As XmlElement, ByVal nodeName As String, ByVal innerXml As String)
+    Private Sub AppendNode(ByVal parentNode As XmlElement, ByVal nodeName As String, ByVal innerText As String)
         Dim xChild As XmlElement = parentNode.OwnerDocument.CreateElement(nodeName)
         parentNode.AppendChild(xChild)
-        xChild.InnerText = innerXml
+        xChild.InnerText = innerText
         xChild.IsEmpty = False
     End Sub
 
-    Private Sub WriteLog(ByVal p1 As String, ByVal p2 As String)
+    Private Sub WriteLog(ByVal source As String, ByVal message As String)
         If Consts.g_WC_LOG_REQUESTS = "1" Then
             Dim appDataFile As String = Path.Combine(Request.PhysicalApplicationPath, "App_Data\log.txt")
-            HelpersObnorelPublic.Log.WriteLine(appDataFile, p1, p2)
+            HelpersObnorelPublic.Log.WriteLine(appDataFile, source, message)
         End If
     End Sub
 
@@ -499,14 +497,14 @@ Partial Class services
             Dim inputStr As System.IO.Stream
             inputStr = Request.InputStream
             If Not IsAllowedToUseThisService(_license, Request) Then inputStr.Close() : Exit Sub
-            Dim buff1(inputStr.Length - 1) As Byte
-            inputStr.Read(buff1, 0, inputStr.Length)
-            Dim DS As DataSet = DeserializeDataset(buff1)
+            Dim buffer(inputStr.Length - 1) As Byte
+            inputStr.Read(buffer, 0, inputStr.Length)
+            Dim DS As DataSet = DeserializeDataset(buffer)
             inputStr.Close()
             Dim tableCount As Integer = 0
             Dim insertCount As Integer = 0
             Dim skipCount As Integer = 0
-            Queries2.ImportExport.ImportData(buff1, , tableCount, insertCount, skipCount)
+            Queries2.ImportExport.ImportData(buffer, , tableCount, insertCount, skipCount)
             Dim msg As String = String.Format("{0} tables affected<br>{1} inserts done.<br>{2} skip errors.", tableCount, insertCount, skipCount)
             Response.StatusDescription = msg
         Catch ex As Exception
@@ -636,7 +634,7 @@ Partial Class services
         Dim sessionid As String = Request.QueryString("sessionid")
         Dim autoprovLicenseKey As String = Request.QueryString("aid")
         Dim phoneid As String = Request.QueryString("licid")
-        Dim ss As String = ""
+        Dim phoneIdLeft As String = ""
         If str > "" And sessionid > "" Then
             str = Replace(str, " ", "+")
             Dim decryptedString As String = DecryptString(str, sessionid)
@@ -645,12 +643,12 @@ Partial Class services
             autoprovLicenseKey = GetQsParamValue(decryptedStringArray, qsParamName.aid)
             phoneid = GetQsParamValue(decryptedStringArray, qsParamName.licid)
 
-            LICID.ParseLICID(phoneid, ss)
+            LICID.ParseLICID(phoneid, phoneIdLeft)
 
         End If
 
         autoprovLicenseKey = AutoprovLibs.v1.JugglerLicenser.GetClearCode(autoprovLicenseKey)
-        Dim unregistered As Boolean = Queries2.NinjaLicensing.UnregisterPhone(autoprovLicenseKey, phoneid, ss)
+        Dim unregistered As Boolean = Queries2.NinjaLicensing.UnregisterPhone(autoprovLicenseKey, phoneid, phoneIdLeft)
 
         If unregistered Then
             'add to the log table
@@ -700,7 +698,7 @@ Partial Class services
             Dim requestIP As String = requ.ServerVariables("REMOTE_ADDR")
             If lic.Licensing.RequestRemoteIPs.IndexOf(requestIP) < 0 Then
                 Dim requestType As String = "" : If requ.QueryString.Count > 0 Then requestType = requ.QueryString(0)
-                XmlResponseError(505, String.Format("Not allowed to use this service. IP ""{0}"" not authorized! Allowed IPs: {1}", requestIP, String.Join("; ", lic.Licensing.RequestRemoteIPs.ToArray)), requestType)
+                XmlResponseError(ResponseErrorType.You_are_not_allowed_to_use_this_service, String.Format("Not allowed to use this service. IP ""{0}"" not authorized! Allowed IPs: {1}", requestIP, String.Join("; ", lic.Licensing.RequestRemoteIPs.ToArray)), requestType)
                 Return False
             End If
         End If

@@ -11,7 +11,7 @@ Public Class Setup
     ''' retMsg tells the step reached; signing works in destinationFolder (the scheme's folder of the
     ''' software folder) on files that are deleted again.
     ''' </summary>
-    Public Shared Sub BuildPhoneSfx(ByRef retMsg As String, ByRef softwareBuffer As Byte(), ByRef destinationFolder As String, aprBuffer As Byte(), softwareFolder As String, templatePath As String, schemeGUID As String, brandName As String, brandIsAllowed As Boolean, langID As String, brandID As String, params As String, isFromRequestURL As Boolean, signSoftware As Boolean)
+    Public Shared Sub BuildPhoneSfx(ByRef retMsg As String, ByRef softwareBuffer As Byte(), ByRef destinationFolder As String, aprBuffer As Byte(), softwareFolder As String, templatePath As String, schemeGUID As String, brandName As String, brandIsAllowed As Boolean, brandFileName As String, archiveName As String, params As String, isFromRequestURL As Boolean, signSoftware As Boolean)
         retMsg = "Reading the setup template " & templatePath
         Dim template() As Byte = File.ReadAllBytes(templatePath)
 
